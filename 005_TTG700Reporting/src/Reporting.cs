@@ -37,7 +37,7 @@ namespace TTG700Reporting
         private TcpClient client = null;
 
         // Earth flat projections
-        private GlobalLatLong.gll glb = new GlobalLatLong.gll();
+        private GlobalLatLong.AdsbPositionDecoder glb = new GlobalLatLong.AdsbPositionDecoder();
 
         // Report Types
         private string databaseFile = string.Empty;
@@ -238,6 +238,9 @@ namespace TTG700Reporting
         /// </summary>
         private void ExportCSVFromConsoleApp()
         {
+            // Called from the constructor, the export waits for the window: the worker reports
+            // through BeginInvoke, and Reporting_Load adds dtMerged's columns.
+            if (!IsHandleCreated) { Shown += delegate { ExportCSVFromConsoleApp(); }; return; }
             // Select the report type Argument
             checkedListReportOptions.SelectedIndex = reportTypeArgument;
 

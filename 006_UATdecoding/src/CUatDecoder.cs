@@ -626,10 +626,10 @@ namespace UATdecoding
                 string tmpRetVal;
                 if (maxbits > 64)
                 {
-                    // The hex dump uses startbit without subtracting one, unlike the decoded path,
-                    // and copies whole covering bytes.
-                    uint startByte = startbit / 8;
-                    uint numBytes = (maxbits + (startbit % 8)) % 8 == 0 ? (maxbits + (startbit % 8)) / 8 : (maxbits + (startbit % 8)) / 8 + 1;
+                    // The hex dump copies the whole bytes that cover the field; start bits are
+                    // one-based here as in the decoded path.
+                    uint startByte = (startbit - 1) / 8;
+                    uint numBytes = (maxbits + ((startbit - 1) % 8)) % 8 == 0 ? (maxbits + ((startbit - 1) % 8)) / 8 : (maxbits + ((startbit - 1) % 8)) / 8 + 1;
                     byte[] temp = new byte[numBytes];
                     Array.Copy(intvShortFrame, startByte, temp, 0, numBytes);
                     tmpRetVal = util_binary2HEX(temp);
