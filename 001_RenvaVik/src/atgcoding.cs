@@ -337,7 +337,7 @@ namespace RenvaVik
                     // only requires one hex run somewhere in the string.
                     val += Convert.ToString(Convert.ToByte(source.Substring(j,1),16),2).PadLeft(4,'0');
                 }
-                return val.PadLeft(l - val.Length < 0 ? 0 : l - val.Length, '0');
+                return val.PadLeft(l, '0');
             }
             else
             {
