@@ -108,7 +108,7 @@ Public Class FilterUI
                 With show
                     .Name = "Show"
                     .HeaderText = "Show"
-                    .Width = 0
+                    .Width = .MinimumWidth
                     .Visible = False
                 End With
                 .Columns.Add(show)
@@ -117,7 +117,7 @@ Public Class FilterUI
                 With output
                     .Name = "Output"
                     .HeaderText = "Output"
-                    .Width = 0
+                    .Width = .MinimumWidth
                     .Visible = False
                 End With
                 .Columns.Add(output)

@@ -263,9 +263,15 @@ Public Class Form1
         Return dtTemp
     End Function
 
+    Private validating As Boolean = False
+
     Private Sub dgdCriterias_CellValidating(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellValidatingEventArgs) Handles dgdCriterias.CellValidating
+        ' Under Mono the EndEdit in Search raises CellValidating again; that nested call is skipped.
+        If validating Then Exit Sub
+        validating = True
         ' Every cell validation re-runs the search, even when nothing changed.
         Search()
+        validating = False
         ' Index 2 is the Show column, given the column order in SetCriteriasGridColumns.
         ' Visibility is then reapplied for all rows.
         If Not dgdCriterias.CurrentCell Is Nothing AndAlso dgdCriterias.CurrentCell.ColumnIndex = 2 Then
