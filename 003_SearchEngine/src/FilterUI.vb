@@ -175,8 +175,8 @@ Public Class FilterUI
     End Sub
 
     ''' <summary>
-    ''' Gives the Column column whatever width is left. With a 555-pixel grid and a 17-pixel scroll
-    ''' bar: 555 - (85 + 90 + 0 + 0 + 170 + 25 + 17 + 4) = 164.
+    ''' Gives the Column column whatever width is left, at least its minimum width. With a 555-pixel
+    ''' grid and a 17-pixel scroll bar: 555 - (85 + 90 + 5 + 5 + 170 + 25 + 17 + 4) = 154.
     ''' </summary>
     Private Sub ResizeColumns()
 
@@ -201,7 +201,7 @@ Public Class FilterUI
                                   w_or + dgdCriterias.RowHeadersWidth + _
                                   SystemInformation.VerticalScrollBarWidth + 4)
 
-        dgdCriterias.Columns("Column").Width = width_col
+        dgdCriterias.Columns("Column").Width = Math.Max(width_col, dgdCriterias.Columns("Column").MinimumWidth)
 
     End Sub
 

@@ -1141,7 +1141,7 @@ namespace TTG700Reporting
         {
             dgdReport.Columns["ID"].Visible = false;
             dgdReport.Columns["MaskName"].Width = 200;
-            dgdReport.Columns["SquitterId"].Visible = false;
+            dgdReport.Columns["SquitterID"].Visible = false;
             dgdReport.Columns["OddEven"].Visible = true;
             dgdReport.Columns["typeName"].Visible = false;
             dgdReport.Columns["size"].Visible = false;
@@ -1199,7 +1199,7 @@ namespace TTG700Reporting
                 dgdReport.RowCount = dt.Rows.Count;
                 dtReport = dt;
                 dtGrid = dt.Copy();
-                dgdData.Columns["SquitterId"].Visible = false;
+                dgdData.Columns["SquitterID"].Visible = false;
                 dgdData.Columns["typeName"].Visible = false;
                 dgdData.Columns["size"].Visible = false;
                 dgdData.Columns["ClassTypeId"].Visible = false;
@@ -1268,7 +1268,7 @@ namespace TTG700Reporting
                 dgdReport.RowCount = dt.Rows.Count;
                 dtReport = dt;
                 dtGrid = dt.Copy();
-                dgdData.Columns["SquitterId"].Visible = false;
+                dgdData.Columns["SquitterID"].Visible = false;
                 dgdData.Columns["typeName"].Visible = false;
                 dgdData.Columns["size"].Visible = false;
                 dgdData.Columns["ClassTypeId"].Visible = false;
@@ -1356,7 +1356,7 @@ namespace TTG700Reporting
                 dgdReport.RowCount = dt.Rows.Count;
                 dtReport = dt;
                 dtGrid = dt.Copy();
-                dgdData.Columns["SquitterId"].Visible = false;
+                dgdData.Columns["SquitterID"].Visible = false;
                 dgdData.Columns["typeName"].Visible = false;
                 dgdData.Columns["size"].Visible = false;
                 dgdData.Columns["ClassTypeId"].Visible = false;
@@ -1451,7 +1451,7 @@ namespace TTG700Reporting
                 dgdReport.RowCount = dt.Rows.Count;
                 dtReport = dt;
                 dtGrid = dt.Copy();
-                dgdData.Columns["SquitterId"].Visible = false;
+                dgdData.Columns["SquitterID"].Visible = false;
                 dgdData.Columns["typeName"].Visible = false;
                 dgdData.Columns["size"].Visible = false;
                 dgdData.Columns["ClassTypeId"].Visible = false;
@@ -1552,7 +1552,7 @@ namespace TTG700Reporting
                 dgdReport.RowCount = dt.Rows.Count;
                 dtReport = dt;
                 dtGrid = dt.Copy();
-                dgdData.Columns["SquitterId"].Visible = false;
+                dgdData.Columns["SquitterID"].Visible = false;
                 dgdData.Columns["typeName"].Visible = false;
                 dgdData.Columns["size"].Visible = false;
                 dgdData.Columns["ClassTypeId"].Visible = false;
@@ -1656,7 +1656,7 @@ namespace TTG700Reporting
             dgdReport.RowCount = dt.Rows.Count;
             dtReport = dt;
             dtGrid = dt.Copy();
-            dgdData.Columns["SquitterId"].Visible = false;
+            dgdData.Columns["SquitterID"].Visible = false;
             dgdData.Columns["typeName"].Visible = false;
             dgdData.Columns["size"].Visible = false;
             dgdData.Columns["ClassTypeId"].Visible = false;
@@ -1741,7 +1741,7 @@ namespace TTG700Reporting
                 dgdReport.RowCount = dt.Rows.Count;
                 dtReport = dt;
                 dtGrid = dt.Copy();
-                dgdData.Columns["SquitterId"].Visible = false;
+                dgdData.Columns["SquitterID"].Visible = false;
                 dgdData.Columns["typeName"].Visible = false;
                 dgdData.Columns["size"].Visible = false;
                 dgdData.Columns["ClassTypeId"].Visible = false;
@@ -1825,7 +1825,7 @@ namespace TTG700Reporting
                 dgdReport.RowCount = dt.Rows.Count;
                 dtReport = dt;
                 dtGrid = dt.Copy();
-                dgdData.Columns["SquitterId"].Visible = false;
+                dgdData.Columns["SquitterID"].Visible = false;
                 dgdData.Columns["typeName"].Visible = false;
                 dgdData.Columns["size"].Visible = false;
                 dgdData.Columns["ClassTypeId"].Visible = false;
@@ -1898,7 +1898,7 @@ namespace TTG700Reporting
                 dgdReport.RowCount = dt.Rows.Count;
                 dtReport = dt;
                 dtGrid = dt.Copy();
-                dgdData.Columns["SquitterId"].Visible = false;
+                dgdData.Columns["SquitterID"].Visible = false;
                 dgdData.Columns["typeName"].Visible = false;
                 dgdData.Columns["size"].Visible = false;
                 dgdData.Columns["ClassTypeId"].Visible = false;
@@ -1989,7 +1989,7 @@ namespace TTG700Reporting
                 dgdReport.RowCount = dt.Rows.Count;
                 dtReport = dt;
                 dtGrid = dt.Copy();
-                dgdData.Columns["SquitterId"].Visible = false;
+                dgdData.Columns["SquitterID"].Visible = false;
                 dgdData.Columns["typeName"].Visible = false;
                 dgdData.Columns["size"].Visible = false;
                 dgdData.Columns["ClassTypeId"].Visible = false;
