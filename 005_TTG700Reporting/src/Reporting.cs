@@ -239,8 +239,13 @@ namespace TTG700Reporting
         private void ExportCSVFromConsoleApp()
         {
             // Called from the constructor, the export waits for the window: the worker reports
-            // through BeginInvoke, and Reporting_Load adds dtMerged's columns.
-            if (!IsHandleCreated) { Shown += delegate { ExportCSVFromConsoleApp(); }; return; }
+            // through BeginInvoke, and Reporting_Load adds dtMerged's columns. A failure still ends
+            // in the error file, as in the constructor.
+            if (!IsHandleCreated)
+            {
+                Shown += delegate { try { ExportCSVFromConsoleApp(); } catch (Exception) { writeToErrorException(Environment.GetCommandLineArgs()); } };
+                return;
+            }
             // Select the report type Argument
             checkedListReportOptions.SelectedIndex = reportTypeArgument;
 

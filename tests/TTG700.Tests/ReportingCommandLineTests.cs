@@ -25,6 +25,15 @@ namespace TTG700.Tests
             return lines.Skip(1).ToArray();
         }
 
+        /// <summary>A listener on a free port of this machine.</summary>
+        private static TcpListener Listen(out int port)
+        {
+            TcpListener listener = new TcpListener(IPAddress.Loopback, 0);
+            listener.Start();
+            port = ((IPEndPoint)listener.LocalEndpoint).Port;
+            return listener;
+        }
+
         private static string Line(string[] lines, string rawData)
         {
             return lines.Single(l => l.Contains(",0x" + rawData + ","));
@@ -112,9 +121,8 @@ namespace TTG700.Tests
         [Fact]
         public void IpOption_SendsTheCompletionNotice()
         {
-            TcpListener listener = new TcpListener(IPAddress.Loopback, 0);
-            listener.Start();
-            int port = ((IPEndPoint)listener.LocalEndpoint).Port;
+            int port;
+            TcpListener listener = Listen(out port);
             var accepted = listener.AcceptTcpClientAsync();
             string sdf = SampleDatabase.Copy();
 
@@ -156,9 +164,8 @@ namespace TTG700.Tests
         [Fact]
         public void TCPClient_SendsToAListenerAndFailsWithoutOne()
         {
-            TcpListener listener = new TcpListener(IPAddress.Loopback, 0);
-            listener.Start();
-            int port = ((IPEndPoint)listener.LocalEndpoint).Port;
+            int port;
+            TcpListener listener = Listen(out port);
             var accepted = listener.AcceptTcpClientAsync();
 
             Assert.True(UtilityCode.TCPClient("done", "127.0.0.1", port));
