@@ -239,15 +239,13 @@ namespace System.Data.SqlServerCe
             return string.Equals(reader.GetDataTypeName(i), "bigint", StringComparison.OrdinalIgnoreCase);
         }
 
-        public int FieldCount { get { return Names.Length; } }
-
         public bool Read() { return ++current < rows.Count; }
 
         public object this[int i] { get { return rows[current][i]; } }
 
         public object this[string name] { get { return rows[current][GetOrdinal(name)]; } }
 
-        public int GetOrdinal(string name)
+        private int GetOrdinal(string name)
         {
             for (int i = 0; i < Names.Length; i++)
                 if (string.Equals(Names[i], name, StringComparison.OrdinalIgnoreCase)) return i;
