@@ -431,6 +431,8 @@ Public Class FilterUI
 
     End Sub
 
+    Private searching As Boolean = False
+
     Private Sub dgdCriterias_CellValueChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgdCriterias.CellValueChanged
 
         If dgdCriterias.Columns(e.ColumnIndex).Name = "SortType" Then
@@ -438,7 +440,12 @@ Public Class FilterUI
                 Sort()
             End If
         Else
+            ' Under Mono the EndEdit in Search commits the cell again and raises CellValueChanged;
+            ' that nested call is skipped.
+            If searching Then Exit Sub
+            searching = True
             Search()
+            searching = False
 
             ' Index 2 is SortType in the order the columns are added.
             If Not dgdCriterias.CurrentCell Is Nothing AndAlso dgdCriterias.CurrentCell.ColumnIndex = 2 Then

@@ -482,7 +482,7 @@ namespace TTG700Reporting
                 {
                     statusProgressBar.Width = splitContainer1.Panel1.Width - 3;
                     Application.DoEvents();
-                    UtilityCode.ExportReport(dtReport, dgdReport, saveFileDialog1.FileName, DLM, statusProgressBar);
+                    UtilityCode.ExportReport(dtGrid.Copy(), dgdReport, saveFileDialog1.FileName, DLM, statusProgressBar);
                 }
             }
         }
@@ -1592,14 +1592,10 @@ namespace TTG700Reporting
             da.Fill(dt);
             cnCe.Close();
 
-            ReportUF_DF16_1(dt, dgdReport);
+            ReportUF_DF16_1(dt, dgdReport, ShowGrid);
         }
 
-        /// <summary>
-        /// Unlike the other builders, this one takes no ShowGrid flag. It always loads the grid and
-        /// never calls MergeDataTables.
-        /// </summary>
-        private void ReportUF_DF16_1(DataTable dt, DataGridView dgdData)
+        private void ReportUF_DF16_1(DataTable dt, DataGridView dgdData, bool ShowGrid)
         {
             DataTable dtMSMessages = new DataTable();
 
@@ -1652,21 +1648,26 @@ namespace TTG700Reporting
                             row[rDr["ColName"].ToString()] = strBin.Substring((int)intStartBit - 1, intMaxBits);
                 }
             }
-            
-            // Add the columns to the dgdReport Grid
-            for (int x = 0; x <= dt.Columns.Count - 1; x++)
-            {
-                dgdReport.Columns.Add(dt.Columns[x].ColumnName, dt.Columns[x].ColumnName);
+            if (ShowGrid)
+            { // Add the columns to the dgdReport Grid
+                for (int x = 0; x <= dt.Columns.Count - 1; x++)
+                {
+                    dgdReport.Columns.Add(dt.Columns[x].ColumnName, dt.Columns[x].ColumnName);
+                }
+                dgdReport.RowCount = dt.Rows.Count;
+                dtReport = dt;
+                dtGrid = dt.Copy();
+                dgdData.Columns["SquitterID"].Visible = false;
+                dgdData.Columns["typeName"].Visible = false;
+                dgdData.Columns["size"].Visible = false;
+                dgdData.Columns["ClassTypeId"].Visible = false;
+                dgdData.Columns["defaulttplffs"].Visible = false;
+                dgdData.Columns["ClassId"].Visible = false;
             }
-            dgdReport.RowCount = dt.Rows.Count;
-            dtReport = dt;
-            dtGrid = dt.Copy();
-            dgdData.Columns["SquitterID"].Visible = false;
-            dgdData.Columns["typeName"].Visible = false;
-            dgdData.Columns["size"].Visible = false;
-            dgdData.Columns["ClassTypeId"].Visible = false;
-            dgdData.Columns["defaulttplffs"].Visible = false;
-            dgdData.Columns["ClassId"].Visible = false;
+            else
+            {
+                MergeDataTables(dt);
+            }
         }
 
         private void PopulateReportGridUF5_1(bool ShowGrid, string UF, string range)

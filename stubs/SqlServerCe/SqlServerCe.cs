@@ -27,7 +27,10 @@ namespace System.Data.SqlServerCe
             get { return Inner == null ? ConnectionState.Closed : Inner.State; }
         }
 
-        /// <summary>The file named by "Data Source", as Mono's own file calls reach it.</summary>
+        /// <summary>
+        /// The file named by "Data Source", as written: Mono's File.Exists and File.Delete and
+        /// Mono.Data.Sqlite each take its full path once, so all of them reach the same file.
+        /// </summary>
         internal static string FileOf(string connectionString)
         {
             foreach (string part in connectionString.Split(';'))
@@ -35,10 +38,7 @@ namespace System.Data.SqlServerCe
                 int eq = part.IndexOf('=');
                 if (eq > 0 && part.Substring(0, eq).Trim().Equals("Data Source", StringComparison.OrdinalIgnoreCase))
                 {
-                    string path = part.Substring(eq + 1).Trim();
-                    if (!string.IsNullOrEmpty(Environment.GetEnvironmentVariable("MONO_IOMAP")))
-                        path = path.Replace('\\', '/');
-                    return path;
+                    return part.Substring(eq + 1).Trim();
                 }
             }
             throw new ArgumentException("The connection string names no Data Source.");

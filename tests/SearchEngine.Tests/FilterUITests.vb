@@ -74,6 +74,15 @@ Public Class FilterUITests
     End Sub
 
     <Fact>
+    Public Sub TypedValues_AreRaisedOnceWhenTheCellIsLeft()
+        _raised.Clear()
+        EditCell(_criterias, "Filter", 0, "KLM")
+        Assert.Equal("[Callsign] = ('KLM')", Assert.Single(_raised)(0).Trim())
+        EditCell(_criterias, "Or1", 0, "BAW")
+        Assert.Equal("[Callsign] = ('KLM')  OR [Callsign] = ('BAW')", LastFilter().Trim())
+    End Sub
+
+    <Fact>
     Public Sub AllowSort_RaisesTheSortExpression_AndClearResetsBoth()
         _filter.chkAllowSort.Checked = True
         Assert.True(_criterias.Columns("SortType").Visible)

@@ -73,17 +73,17 @@ namespace TTG700.Tests
         [Fact]
         public void PrepareTables_ThenCreateCSVFiles()
         {
-            // TTGData.sdf goes to c:\temp, which Mono (MONO_IOMAP=all) and the stand-in both take
-            // relative to the working directory.
+            // Under Mono (MONO_IOMAP=all) c:\temp\TTGData.sdf is a file of that name in the working
+            // directory, and c:\MSCeMasks.csv is MSCeMasks.csv in its folder c:.
             string folder = SampleDatabase.NewFolder();
-            Directory.CreateDirectory(Path.Combine(folder, "c:", "temp"));
+            Directory.CreateDirectory(Path.Combine(folder, "c:"));
             Directory.CreateDirectory(Path.Combine(Application.StartupPath, "Messages"));
             Environment.CurrentDirectory = folder;
             CreateMasterDetailsTables.ConnectionString = SampleDatabase.SourceConnection;
+            string sdf = @"c:\temp\TTGData.sdf";
 
             // A failure shows a message box, so the call must come back on its own.
             Assert.True(Task.Run(() => CreateMasterDetailsTables.PrepareTables()).Wait(120000));
-            string sdf = Path.Combine(folder, "c:", "temp", "TTGData.sdf");
             DataTable master = Query(sdf, "SELECT SquitterID FROM MasterData");
             Assert.Equal(500, master.Rows.Count);
             Assert.Equal(500, master.Rows.Cast<DataRow>().Max(r => (int)r["SquitterID"]));
@@ -104,6 +104,10 @@ namespace TTG700.Tests
             Assert.Equal("SQUITTER,SQUITTERMP,TYPE,REGISTERNUMBER,MASK,PATTERN", file[0]);
             Assert.Contains("UF21 Comm-A Identity Request,UF21,2,R300,M11111000" + new string('0', 104) + ",P10101000" + new string('0', 104), file);
             Assert.Equal(25, file.Length);
+
+            // A second run replaces the file that the first wrote.
+            Assert.True(Task.Run(() => CreateMasterDetailsTables.PrepareTables()).Wait(120000));
+            Assert.Equal(500, Query(sdf, "SELECT SquitterID FROM MasterData").Rows.Count);
         }
     }
 }

@@ -84,6 +84,12 @@ namespace TTG700.Tests
         }
 
         [Fact]
+        public void UF_DF16_MergesBothDirectionsByTime()
+        {
+            Assert.Equal(new[] { "UF16 ACAS", "UF16 RA Broadcast", "DF16" }, Export("UF_DF16").Select(l => l.Split(',')[2]));
+        }
+
+        [Fact]
         public void UAT_DecodesFramesThroughTheLayouts()
         {
             string[] lines = Export("uat");
