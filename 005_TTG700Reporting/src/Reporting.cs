@@ -2253,7 +2253,7 @@ namespace TTG700Reporting
                 strDataColumns += strDataTime;
                 if (strDataColumns.IndexOf("AA=") >= 0)
                     if (strDataColumns.IndexOf(",AP=") > 0)
-                        strDataColumns = strDataColumns.Substring(0, strDataColumns.IndexOf(",AP") - 3);
+                        strDataColumns = strDataColumns.Substring(0, strDataColumns.IndexOf(",AP") + 1);
                 // This drops the trailing delimiter; an empty text stays empty.
                 if (strDataColumns != string.Empty)
                     newRow["Data"] = strDataColumns.Substring(0, strDataColumns.Length - 1);

@@ -86,7 +86,10 @@ namespace TTG700.Tests
         [Fact]
         public void UF_DF16_MergesBothDirectionsByTime()
         {
-            Assert.Equal(new[] { "UF16 ACAS", "UF16 RA Broadcast", "DF16" }, Export("UF_DF16").Select(l => l.Split(',')[2]));
+            string[] lines = Export("UF_DF16");
+            Assert.Equal(new[] { "UF16 ACAS", "UF16 RA Broadcast", "DF16" }, lines.Select(l => l.Split(',')[2]));
+            // With an AP column the text is cut at the delimiter before AP, keeping the value in front of it whole.
+            Assert.EndsWith(",0x804186B830000000000000000000,AA=4840D6", lines[2]);
         }
 
         [Fact]
