@@ -1648,26 +1648,26 @@ namespace TTG700Reporting
                             row[rDr["ColName"].ToString()] = strBin.Substring((int)intStartBit - 1, intMaxBits);
                 }
             }
-            if (ShowGrid)
-            { // Add the columns to the dgdReport Grid
-                for (int x = 0; x <= dt.Columns.Count - 1; x++)
-                {
-                    dgdReport.Columns.Add(dt.Columns[x].ColumnName, dt.Columns[x].ColumnName);
-                }
-                dgdReport.RowCount = dt.Rows.Count;
-                dtReport = dt;
-                dtGrid = dt.Copy();
-                dgdData.Columns["SquitterID"].Visible = false;
-                dgdData.Columns["typeName"].Visible = false;
-                dgdData.Columns["size"].Visible = false;
-                dgdData.Columns["ClassTypeId"].Visible = false;
-                dgdData.Columns["defaulttplffs"].Visible = false;
-                dgdData.Columns["ClassId"].Visible = false;
-            }
-            else
+            if (!ShowGrid)
             {
                 MergeDataTables(dt);
+                return;
             }
+            
+            // Add the columns to the dgdReport Grid
+            for (int x = 0; x <= dt.Columns.Count - 1; x++)
+            {
+                dgdReport.Columns.Add(dt.Columns[x].ColumnName, dt.Columns[x].ColumnName);
+            }
+            dgdReport.RowCount = dt.Rows.Count;
+            dtReport = dt;
+            dtGrid = dt.Copy();
+            dgdData.Columns["SquitterID"].Visible = false;
+            dgdData.Columns["typeName"].Visible = false;
+            dgdData.Columns["size"].Visible = false;
+            dgdData.Columns["ClassTypeId"].Visible = false;
+            dgdData.Columns["defaulttplffs"].Visible = false;
+            dgdData.Columns["ClassId"].Visible = false;
         }
 
         private void PopulateReportGridUF5_1(bool ShowGrid, string UF, string range)
