@@ -679,11 +679,13 @@ namespace RenvaVik
                             break;
                         case msktype.UFModeS56Bits:
                         case msktype.UFInterrogation56Bits:
+                        case msktype.DFReply:
                             CalculateUFAPFieldShort(ref msg, ref ppi);
                             break;
-                        // A 56-bit frame with this type computes no parity, so ppi keeps the value
-                        // the caller passed in.
+                        // Any other 56-bit frame gets the PI parity, as in the 112-bit default.
                         case msktype.UFModeS112Bits:
+                        default:
+                            CalculatePIFieldShort(ref msg, ref ppi);
                             break;
                     }
                     break;
@@ -1009,8 +1011,7 @@ namespace RenvaVik
                     }
                     else
                     {
-                        // Removes bit 6 before Gillham decoding.
-                        value = (uint)(((value & 0x1F80) >> 1) | (value & 0x3F));
+                        // The 12-bit code carries no M bit, so it goes to Gillham decoding as it is.
                         returnvalue = ConvertQBitZeroToAltitude(value);
                     }
                 }
@@ -2185,10 +2186,9 @@ namespace RenvaVik
                 data = data - 360;
             }
 
+            signbit = 0;
             uint returnvalue = (uint)(data / lsb);
 
-            // signbit is set only here. For a non-negative angle it keeps the value the caller
-            // passed in.
             if (data < 0)
             {
                 returnvalue = (uint)(returnvalue & (uint)(Math.Pow(2, maxbits) - 1));

@@ -158,7 +158,7 @@ Public Class FilterUI
                     dgdCriterias.Rows.Add()
                     ' This text is used as the bracketed column name in both expressions and as
                     ' the key for the column lookup in CellValueChanged.
-                    dgdCriterias("Column", rowCount).Value = c.HeaderText
+                    dgdCriterias("Column", rowCount).Value = c.Name
                     dgdCriterias("Criteria", rowCount).Value = "Equal"
                     dgdCriterias("Show", rowCount).Value = True
                     dgdCriterias("Filter", rowCount).Value = ""
@@ -233,8 +233,8 @@ Public Class FilterUI
 
     ''' <summary>
     ''' Each row with Output set adds "term AND ". Each non-empty Or cell removes that trailing "AND
-    ''' " and appends " OR term AND ". Example: Filter "a", Or1 "b" gives "[N] = ('a')  OR [N] =
-    ''' ('b')" after the final trim.
+    ''' " and appends " OR term AND ". Example: Filter "a", Or1 "b" gives "([N] = ('a')  OR [N] =
+    ''' ('b'))" after the final trim.
     ''' </summary>
     Private Sub Search()
 
@@ -245,6 +245,7 @@ Public Class FilterUI
 
         For i As Integer = 0 To dgdCriterias.Rows.Count - 1
             If dgdCriterias("Output", i).Value = True Then
+                Dim rowStart As Integer = RowFilter.Length
                 If Not dgdCriterias("Filter", i).Value Is Nothing AndAlso Not IsDBNull(dgdCriterias("Filter", i).Value) AndAlso dgdCriterias("Filter", i).Value.ToString.Trim.Length > 0 Then
                     Select Case dgdCriterias("Criteria", i).Value
                         Case "Contains"
@@ -260,7 +261,7 @@ Public Class FilterUI
                         Case "Equal"
                             RowFilter &= "[" & dgdCriterias("Column", i).Value.ToString & "] = ('" & dgdCriterias("Filter", i).Value.ToString & "') AND "
                         ' "Between" lands here for its first value. The Or loop then replaces the
-                        ' whole expression with the range.
+                        ' row's term with the range.
                         Case Else
                             RowFilter &= "[" & dgdCriterias("Column", i).Value.ToString & "] LIKE ('%" & dgdCriterias("Filter", i).Value.ToString & "%') AND "
                     End Select
@@ -272,7 +273,7 @@ Public Class FilterUI
                     If dgdCriterias.Columns(j).Name.ToString.Substring(0, 2).ToUpper = "OR" Then
                         col_name = dgdCriterias.Columns(j).Name.ToString
                         If Not dgdCriterias(col_name, i).Value Is Nothing AndAlso Not IsDBNull(dgdCriterias(col_name, i).Value) AndAlso dgdCriterias(col_name, i).Value.ToString.Trim.Length > 0 Then
-                            If RowFilter.Length > 0 Then
+                            If RowFilter.Length > rowStart Then
                                 RowFilter = RowFilter.Substring(0, RowFilter.Length - 4) ' Whithout the "AND " string
                             End If
                             Select Case dgdCriterias("Criteria", i).Value
@@ -290,21 +291,26 @@ Public Class FilterUI
                                     RowFilter &= " OR [" & dgdCriterias("Column", i).Value.ToString & "] = ('" & dgdCriterias(col_name, i).Value.ToString & "') AND "
                                 Case "Between"
                                     If CType(dgdCriterias("Filter", i).Value.ToString, String) IsNot Nothing AndAlso CType(dgdCriterias(col_name, i).Value.ToString, String) IsNot Nothing AndAlso dgdCriterias("Filter", i).Value.ToString <> String.Empty AndAlso dgdCriterias(col_name, i).Value.ToString <> String.Empty Then
-                                        ' This assigns rather than appends, and the range has no
-                                        ' trailing "AND ", which is why IsBetween skips the trim
-                                        ' below.
-                                        RowFilter = "(" & _
+                                        ' The range replaces this row's term and ends with "AND " like
+                                        ' the other terms.
+                                        RowFilter = RowFilter.Substring(0, rowStart) & "(" & _
                                                         "[" & dgdCriterias("Column", i).Value.ToString & "] >= ('" & _
                                                         dgdCriterias("Filter", i).Value.ToString & "') AND [" & dgdCriterias("Column", i).Value.ToString & "] <= ('" & _
-                                                        dgdCriterias(col_name, i).Value.ToString & "'))"
-
-                                        IsBetween = True
+                                                        dgdCriterias(col_name, i).Value.ToString & "')) AND "
                                     End If
                             End Select
                         End If
                     End If
                 Next
 
+                ' A row's terms joined by OR are grouped, so the other rows' conditions hold for
+                ' each of them; a row with only Or values loses its leading OR.
+                If RowFilter.Length > rowStart Then
+                    Dim terms As String = RowFilter.Substring(rowStart, RowFilter.Length - rowStart - 4)
+                    If terms.StartsWith(" OR ") Then terms = terms.Substring(4)
+                    If terms.Contains(" OR ") Then terms = "(" & terms.Trim & ") "
+                    RowFilter = RowFilter.Substring(0, rowStart) & terms & "AND "
+                End If
             End If
         Next
 
@@ -316,8 +322,7 @@ Public Class FilterUI
 
                 If RowFilter.IndexOf("AND") > 0 Then
                     RowFilter = RowFilter.Substring(0, RowFilter.Length - 4)  ' Whithout the "AND " string
-                    ' This applies when only Or cells were filled. " OR [A] = ('x') AND " becomes
-                    ' " [A] = ('x') ".
+                    ' Rows drop their leading " OR " above, so this no longer applies.
                     If RowFilter.Substring(0, 4).ToUpper = " OR " Then
                         RowFilter = RowFilter.Substring(3)
                     End If
@@ -370,6 +375,7 @@ Public Class FilterUI
     ''' </summary>
     Private Sub dgdCriterias_CellValidating(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellValidatingEventArgs) Handles dgdCriterias.CellValidating
 
+        If dgdCriterias.Columns(e.ColumnIndex).ReadOnly Then Return
         If e.FormattedValue.ToString.IndexOf("'") >= 0 Or _
          e.FormattedValue.ToString.IndexOf("[") >= 0 Or _
          e.FormattedValue.ToString.IndexOf("]") >= 0 Or _
@@ -377,7 +383,6 @@ Public Class FilterUI
          e.FormattedValue.ToString.IndexOf(")") >= 0 Or _
          e.FormattedValue.ToString.IndexOf("%") >= 0 Or _
          e.FormattedValue.ToString.IndexOf("+") >= 0 Or _
-         e.FormattedValue.ToString.IndexOf("-") >= 0 Or _
          e.FormattedValue.ToString.IndexOf("=") >= 0 Or _
          e.FormattedValue.ToString.IndexOf("{") >= 0 Or _
          e.FormattedValue.ToString.IndexOf("}") >= 0 Then

@@ -144,6 +144,7 @@ Public Class Form1
         For Row = 0 To dgdCriterias.Rows.Count - 1
             ' An unchecked Output excludes the whole row, including its alternatives.
             If dgdCriterias("Output", Row).Value = True Then
+                Dim rowStart As Integer = strFilter.Length
                 If Not dgdCriterias("Filter", Row).Value Is Nothing AndAlso _
                    Not IsDBNull(dgdCriterias("Filter", Row).Value) AndAlso _
                    dgdCriterias("Filter", Row).Value.ToString.Trim.Length > 0 Then
@@ -192,16 +193,24 @@ Public Class Form1
                         If Not dgdCriterias(or_col, Row).Value Is Nothing AndAlso _
                             Not IsDBNull(dgdCriterias(or_col, Row).Value) AndAlso _
                             dgdCriterias(or_col, Row).Value.ToString.Trim.Length > 0 Then
-                            ' Drops the trailing "AND " (4 characters) so this alternative joins
-                            ' the previous term with OR. For example, "[A] LIKE ('%x%') AND "
+                            ' Drops the trailing "AND " (4 characters) of this row's own term so
+                            ' this alternative joins it with OR. For example, "[A] LIKE ('%x%') AND "
                             ' becomes "[A] LIKE ('%x%')  OR [A] LIKE ('%y%') AND ".
-                            If strFilter.Length > 0 Then strFilter = strFilter.Substring(0, strFilter.Length - 4)
+                            If strFilter.Length > rowStart Then strFilter = strFilter.Substring(0, strFilter.Length - 4)
                             ' Alternatives always use a "contains" match, whatever the row's
                             ' Criteria says.
                             strFilter = strFilter & " OR [" & dgdCriterias("Column", Row).Value.ToString & "] LIKE ('%" & dgdCriterias(or_col, Row).Value.ToString & "%') AND "
                         End If
                     End If
                 Next
+                ' A row's terms joined by OR are grouped, so the other rows' conditions hold for
+                ' each of them; a row with only alternatives loses its leading OR.
+                If strFilter.Length > rowStart Then
+                    Dim terms As String = strFilter.Substring(rowStart, strFilter.Length - rowStart - 4)
+                    If terms.StartsWith(" OR ") Then terms = terms.Substring(4)
+                    If terms.Contains(" OR ") Then terms = "(" & terms.Trim & ") "
+                    strFilter = strFilter.Substring(0, rowStart) & terms & "AND "
+                End If
             End If
         Next
         'Apply filter
@@ -210,7 +219,7 @@ Public Class Form1
         If strFilter.IndexOf("AND") > 0 Then
             ' Every term ends with "AND ", so the last 4 characters are removed here.
             strFilter = strFilter.Substring(0, strFilter.Length - 4)
-            ' If only alternatives were entered, the text starts with " OR "; Substring(3) cuts
+            ' Rows drop their leading " OR " above, so this no longer applies; Substring(3) cuts
             ' the "OR" and keeps " [Col]...".
             If strFilter.Substring(0, 4).ToUpper = " OR " Then
                 strFilter = strFilter.Substring(3)

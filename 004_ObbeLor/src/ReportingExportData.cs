@@ -213,11 +213,11 @@ namespace ObbeLor
                 // not used here, though it stays open until finally.
                 PopulateCeSupportTables();
             }
-            catch (Exception ex)
+            catch (Exception)
             {
-                // Any failure ends the export quietly. The compact file may then hold only part of
-                // the data, and the caller is not told.
-                string ss = ex.Message;
+                // Any failure ends the export and goes on to the caller, since the compact file may
+                // then hold only part of the data.
+                throw;
             }
             finally
             {
@@ -292,10 +292,9 @@ namespace ObbeLor
                             for (int i = 0; i <= fieldCount; i++)
                             {
 
-                                // Every value is converted to text. DBNull becomes an empty
-                                // string, and that fails for the int columns, which throws and
-                                // leaves allOK false.
-                                rec[i + 1] = myReader[i].ToString();
+                                // Every value is converted to text; DBNull stays a null, which the
+                                // int columns take.
+                                rec[i + 1] = myReader[i] is DBNull ? myReader[i] : myReader[i].ToString();
 
                             }
 
@@ -310,12 +309,12 @@ namespace ObbeLor
                 }
 
                 // The result set is closed only on success. The finally block then closes both
-                // connections in every case.
+                // connections in every case, and a failure goes on to ExportData.
                 rs.Close();
                 allOK = true;
             }
             catch (Exception)
-            { }
+            { throw; }
             finally
             {
                 mySqlConnection.Close();
@@ -652,13 +651,13 @@ namespace ObbeLor
                 ceCommand.Parameters.Clear();
 
                 ceCommand.Parameters.Add("@pk", System.Data.SqlDbType.Int).Value = row["pk"].ToString();
-                ceCommand.Parameters.Add("@maskid", System.Data.SqlDbType.Int).Value = row["maskid"].ToString();
-                ceCommand.Parameters.Add("@startbit", System.Data.SqlDbType.Int).Value = row["startbit"].ToString();
-                ceCommand.Parameters.Add("@maxbits", System.Data.SqlDbType.Int).Value = row["maxbits"].ToString();
-                ceCommand.Parameters.Add("@codingid", System.Data.SqlDbType.Int).Value = row["codingid"].ToString();
+                ceCommand.Parameters.Add("@maskid", System.Data.SqlDbType.Int).Value = row["maskid"];
+                ceCommand.Parameters.Add("@startbit", System.Data.SqlDbType.Int).Value = row["startbit"];
+                ceCommand.Parameters.Add("@maxbits", System.Data.SqlDbType.Int).Value = row["maxbits"];
+                ceCommand.Parameters.Add("@codingid", System.Data.SqlDbType.Int).Value = row["codingid"];
                 ceCommand.Parameters.Add("@format", System.Data.SqlDbType.NVarChar, 100).Value = row["format"].ToString();
                 ceCommand.Parameters.Add("@name", System.Data.SqlDbType.NVarChar, 100).Value = row["name"].ToString();
-                ceCommand.Parameters.Add("@columnnum", System.Data.SqlDbType.Int).Value = row["columnnum"].ToString();
+                ceCommand.Parameters.Add("@columnnum", System.Data.SqlDbType.Int).Value = row["columnnum"];
 
                 ceCommand.CommandText = sCommand;
 
@@ -676,7 +675,7 @@ namespace ObbeLor
 
                 ceCommand.Parameters.Add("@columnnum", System.Data.SqlDbType.Int).Value = row["columnnum"].ToString();
                 ceCommand.Parameters.Add("@header", System.Data.SqlDbType.NVarChar, 100).Value = row["header"].ToString();
-                ceCommand.Parameters.Add("@show",System.Data.SqlDbType.Int).Value = row["show"].ToString();
+                ceCommand.Parameters.Add("@show",System.Data.SqlDbType.Int).Value = row["show"];
 
                 ceCommand.CommandText = sCommand;
 

@@ -41,9 +41,9 @@ namespace TTG700Reporting
 
         /// <summary>
         /// Order matters: every source table is filled before CreateDataBase deletes and recreates
-        /// the compact file, and MasterData must exist before PopulateCeTables inserts into it. Any
-        /// failure is reported in a message box and not rethrown, so callers cannot tell success
-        /// from failure.
+        /// the compact file, and MasterData must exist before PopulateCeTables inserts into it, so a
+        /// file that could not be made ends the run. Any failure is reported in a message box and
+        /// not rethrown, so callers cannot tell success from failure.
         /// </summary>
         public static void PrepareTables()
         {
@@ -51,9 +51,10 @@ namespace TTG700Reporting
             SqlCommand cmd = new SqlCommand();
             string strSql = string.Empty;
 
-            // Only dtMaster is reset here. dtMSMasks and dtMSMessages keep earlier rows, so a
-            // second call in one session appends duplicates.
+            // The tables are reset, so a second call in one session starts from the source again.
             dtMaster = new DataTable();
+            dtMSMasks = new DataTable();
+            dtMSMessages = new DataTable();
 
             conn.Open();
             cmd.Connection = conn;
@@ -135,7 +136,7 @@ namespace TTG700Reporting
                 // parameters.
                 cmd.Parameters.Clear();
 
-                CreateDataBase();
+                if (!CreateDataBase()) return;
 
                 PopulateCeTables();
                 CreateCeSupportTables();

@@ -353,7 +353,7 @@ namespace TTG700Reporting
 
             // A table with no rows still yields one page, "1 to 0". ranges is therefore never
             // empty after this, and ranges[SelectedIndex] can be read.
-            for (int x = 0; x <= pages; x += rangeSize)
+            for (int x = 0; x < pages || x == 0; x += rangeSize)
             {
                 string top = string.Empty;
                     if ((x + rangeSize) > pages)
@@ -474,7 +474,7 @@ namespace TTG700Reporting
             else
             {
                 saveFileDialog1.Title = "Export Report";
-                saveFileDialog1.Filter = "CSV file|.csv";
+                saveFileDialog1.Filter = "CSV file|*.csv";
                 saveFileDialog1.FileName = "TTGData_" + DateTime.Now.ToString("yyyy_MM_dd_HH_mm_ss") + ".csv";
                 string fileName = saveFileDialog1.FileName;
                 // User presses Ok
@@ -482,7 +482,7 @@ namespace TTG700Reporting
                 {
                     statusProgressBar.Width = splitContainer1.Panel1.Width - 3;
                     Application.DoEvents();
-                    UtilityCode.ExportReport(dtGrid.Copy(), dgdReport, saveFileDialog1.FileName, DLM, statusProgressBar);
+                    UtilityCode.ExportReport(dtGrid, dgdReport, saveFileDialog1.FileName, DLM, statusProgressBar);
                 }
             }
         }
@@ -494,7 +494,7 @@ namespace TTG700Reporting
         private void mnuExportAllData_Click(object sender, EventArgs e)
         {
             saveFileDialog1.Title = "Export Report";
-            saveFileDialog1.Filter = "CSV file|.csv";
+            saveFileDialog1.Filter = "CSV file|*.csv";
             saveFileDialog1.FileName = "TTGData_" + DateTime.Now.ToString("yyyy_MM_dd_HH_mm_ss") + ".csv";
             string fileName = saveFileDialog1.FileName;
             // User presses Ok
@@ -1000,7 +1000,7 @@ namespace TTG700Reporting
                                         decoded = true;
                                         Searching = "x";
                                         string strBinDB = UtilityCode.HexStringToBinaryString(drInner["Data"].ToString());
-                                        intOddEvenDB = Convert.ToInt32(strBinDB.Substring(53, 1));
+                                        intOddEvenDB = Convert.ToInt32(strBinDB.Substring((int)row["ClassId"] == 334 ? 63 : 53, 1));
                                         if (intOddEvenDB == 1)
                                         {
                                             dvfilter[0]["Odd"] = drInner["Data"].ToString();
@@ -1010,7 +1010,7 @@ namespace TTG700Reporting
                                             dvfilter[0]["Even"] = drInner["Data"].ToString();
                                         }
                                     }
-                                    drSes.Close();
+                                    drInner.Close();
                                 }
                                 else
                                 {
@@ -1121,6 +1121,7 @@ namespace TTG700Reporting
                         }
                 }
             }
+            cnCe.Close();
 
             if (ShowGrid)
             { // Add the columns to the dgdReport Grid
@@ -2250,10 +2251,10 @@ namespace TTG700Reporting
                 
                 
 
-                strDataColumns += strDataTime;
                 if (strDataColumns.IndexOf("AA=") >= 0)
                     if (strDataColumns.IndexOf(",AP=") > 0)
                         strDataColumns = strDataColumns.Substring(0, strDataColumns.IndexOf(",AP") + 1);
+                strDataColumns += strDataTime;
                 // This drops the trailing delimiter; an empty text stays empty.
                 if (strDataColumns != string.Empty)
                     newRow["Data"] = strDataColumns.Substring(0, strDataColumns.Length - 1);
@@ -2714,6 +2715,7 @@ namespace TTG700Reporting
                 cnCe.Close();
             
             }
+            cnCe.Close();
             return dt;
         }
         

@@ -93,11 +93,10 @@ namespace TTG700Reporting
                 {
                     if (dgd.Columns[i].Visible == true)
                     {
-                        // The 0x prefix is written back into the DataTable row itself, so the
-                        // table the caller holds is changed by the export. Data values that
-                        // contain a comma are left without the prefix.
+                        // The 0x prefix goes into the line only, so the caller's table is left as
+                        // it is. Data values that contain a comma are left without the prefix.
                         if ((dgd.Columns[i].Name == "RawData" || dgd.Columns[i].Name == "AA") || ((dgd.Columns[i].Name == "Data" && !dr[i].ToString().Contains(","))))
-                            dr[i] = "0x" + dr[i];
+                            line = line + "0x";
                             line = line + dr[i].ToString() + DLM;
                     }
                     
@@ -151,9 +150,8 @@ namespace TTG700Reporting
                 line = dr["SQUITTER"].ToString() + ",";
                 line += dr["SQUITTERMP"].ToString() + ",";
                 line += dr["TYPE"].ToString() + ",";
-                // A database null is a DBNull object, never null, so this test always takes the
-                // first branch.
-                line += (dr["REGISTERNUMBER"] != null) ? ("R" + dr["REGISTERNUMBER"].ToString() + ",") : "R00,";
+                // A database null is a DBNull object and gives R00.
+                line += (dr["REGISTERNUMBER"] != DBNull.Value) ? ("R" + dr["REGISTERNUMBER"].ToString() + ",") : "R00,";
                 // The mask and pattern are written as bit strings with the prefixes M and P.
                 line += "M" + HexStringToBinaryString(dr["MASK"].ToString()) + ",";
                 line += "P" + HexStringToBinaryString(dr["PATTERN"].ToString());
@@ -610,8 +608,8 @@ namespace TTG700Reporting
             }
 
             string headingBits = bin1.Substring(52, 5);
-            // Five heading bits scaled by 11; the top code 31 gives 341.
-            double heading = Convert.ToInt32(headingBits, 2) * 11;
+            // Five heading bits in 360 / 32 = 11.25 degree steps; the top code 31 gives 348.75.
+            double heading = Convert.ToInt32(headingBits, 2) * 11.25;
             result[4] = heading.ToString("0");
 
             return result;

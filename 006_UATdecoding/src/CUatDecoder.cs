@@ -373,20 +373,23 @@ namespace UATdecoding
             // rounded up to whole bytes. Example: startbit 13, maxbits 12 gives (12 + 5) = 17
             // bits, so 3 bytes.
             uint numBytes = (maxbits + (startbit % 8)) % 8 == 0 ? (maxbits + (startbit % 8)) / 8 : (maxbits + (startbit % 8)) / 8 + 1;
-            byte[] tmpData = new byte[8];
-            // The covering bytes are placed right-aligned in an 8-byte buffer so that, after
-            // reversal, the little-endian ToUInt64 reads them as a big-endian number.
-            Array.Copy(rcvdData, startByte, tmpData, 8 - numBytes, numBytes);
+            byte[] tmpData = new byte[9];
+            // The covering bytes are placed right-aligned in a 9-byte buffer so that, after
+            // reversal, the little-endian ToUInt64 reads the low 8 of them as a big-endian number.
+            Array.Copy(rcvdData, startByte, tmpData, 9 - numBytes, numBytes);
             Array.Reverse(tmpData);
             retVal = BitConverter.ToUInt64(tmpData, 0);
 
             // Shifts out the unused low bits after the field's last bit. Example: startbit 13,
             // maxbits 12 ends at bit 25, 25 % 8 = 1, so the divisor is 1 << 7.
-            divisor = 1ul << (byte)((8 - ((startbit + maxbits) % 8)) % 8);
+            uint lowBits = (8 - ((startbit + maxbits) % 8)) % 8;
+            divisor = 1ul << (byte)lowBits;
             retVal /= divisor;
-            // Keeps only maxbits low bits. The shift count is masked by the language to six bits,
-            // so a maxbits of 64 yields a mask of zero.
-            divisor = (1ul << (byte)maxbits) - 1;
+            // A ninth covering byte (58 to 64 bits off a byte boundary) holds the field's top bits.
+            if (numBytes == 9)
+                retVal |= (ulong)tmpData[8] << (byte)(64 - lowBits);
+            // Keeps only maxbits low bits; a 64-bit field keeps them all.
+            divisor = maxbits >= 64 ? ulong.MaxValue : (1ul << (byte)maxbits) - 1;
             retVal &= divisor;
 
             return retVal;
@@ -435,19 +438,19 @@ namespace UATdecoding
             catch
             {
                 Console.Beep();
-                decodeDataReader = null;
+                throw;
             }
             return decodeDataReader;
         }
 
+        private uint AGstate = 0;
+
         private string decodeAdsbField(string name, uint startbit, uint maxbits, uint codingId, string Format, ulong val)
         {
-            uint AGstate = 0;
             string retVal = "";
 
             // The A/G state is taken from the low bit of any field whose name starts with "A/G".
-            // Fields come in startBit order, so it is only set within this call for that field
-            // itself.
+            // Fields come in startBit order, so it is kept for the velocity fields that follow.
             if(name.StartsWith("A/G"))
                 AGstate = (uint)(val & 1);
             switch(codingId)

@@ -13,12 +13,14 @@ Public Class FilterUITests
         table.Columns.Add("Callsign")
         table.Columns.Add("Level", GetType(Integer))
         table.Columns.Add("Hidden")
-        table.Rows.Add("KLM1023", 100, "x")
+        table.Columns.Add("MU-AID")
+        table.Rows.Add("KLM1023", 100, "x", "4840D6")
         _grid.DataSource = table
         _host.Controls.Add(_grid)
         _host.Show()
         Application.DoEvents()
         _grid.Columns("Hidden").Visible = False
+        _grid.Columns("Level").HeaderText = "Flight level (ft)"
         _filter.DataGridView = _grid
         AddHandler _filter.SearchCommited, Sub(f, s) _raised.Add({f, s})
         _host.Controls.Add(_filter)
@@ -37,7 +39,7 @@ Public Class FilterUITests
 
     <Fact>
     Public Sub CriteriaRows_ComeFromTheVisibleColumns()
-        Assert.Equal(2, _criterias.Rows.Count)
+        Assert.Equal(3, _criterias.Rows.Count)
         Assert.Equal("Callsign", _criterias("Column", 0).Value)
         Assert.Equal("Level", _criterias("Column", 1).Value)
         Assert.Equal("Equal", _criterias("Criteria", 0).Value)
@@ -61,16 +63,36 @@ Public Class FilterUITests
     Public Sub OrValues_AndBetween()
         _criterias("Filter", 0).Value = "KLM"
         _criterias("Or1", 0).Value = "BAW"
-        Assert.Equal("[Callsign] = ('KLM')  OR [Callsign] = ('BAW')", LastFilter().Trim())
+        Assert.Equal("([Callsign] = ('KLM')  OR [Callsign] = ('BAW'))", LastFilter().Trim())
 
         ' Only Or values: the leading OR is dropped.
         _criterias("Filter", 0).Value = ""
         Assert.Equal("[Callsign] = ('BAW')", LastFilter().Trim())
 
+        ' The range joins the other rows' conditions.
         _criterias("Criteria", 1).Value = "Between"
         _criterias("Filter", 1).Value = "100"
         _criterias("Or1", 1).Value = "200"
-        Assert.Equal("([Level] >= ('100') AND [Level] <= ('200'))", LastFilter())
+        Assert.Equal("[Callsign] = ('BAW') AND ([Level] >= ('100') AND [Level] <= ('200'))", LastFilter().Trim())
+    End Sub
+
+    <Fact>
+    Public Sub Rows_AreJoinedByAnd_WithTheirOrValuesGrouped()
+        _criterias("Filter", 0).Value = "KLM"
+        _criterias("Or1", 1).Value = "200"
+        Assert.Equal("[Callsign] = ('KLM') AND [Level] = ('200')", LastFilter().Trim())
+        _criterias("Filter", 1).Value = "100"
+        Assert.Equal("[Callsign] = ('KLM') AND ([Level] = ('100')  OR [Level] = ('200'))", LastFilter().Trim())
+    End Sub
+
+    <Fact>
+    Public Sub ColumnCellsAndSignedValues_PassValidation()
+        Using watcher As New MessageBoxWatcher()
+            _criterias.CurrentCell = _criterias("Column", 2)
+            EditCell(_criterias, "Filter", 1, "-5")
+            Assert.Empty(watcher.Captions)
+        End Using
+        Assert.Equal("[Level] = ('-5')", LastFilter().Trim())
     End Sub
 
     <Fact>
@@ -79,7 +101,7 @@ Public Class FilterUITests
         EditCell(_criterias, "Filter", 0, "KLM")
         Assert.Equal("[Callsign] = ('KLM')", Assert.Single(_raised)(0).Trim())
         EditCell(_criterias, "Or1", 0, "BAW")
-        Assert.Equal("[Callsign] = ('KLM')  OR [Callsign] = ('BAW')", LastFilter().Trim())
+        Assert.Equal("([Callsign] = ('KLM')  OR [Callsign] = ('BAW'))", LastFilter().Trim())
     End Sub
 
     <Fact>

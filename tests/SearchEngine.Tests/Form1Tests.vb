@@ -77,6 +77,15 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
+    Public Sub Rows_AreJoinedByAnd_WithTheirOrValuesGrouped()
+        Search("Mode S Address", "Contains", "40")
+        Search("Callsign", "Contains", "", "BAW")
+        Assert.Equal({"BAW256"}, Shown("Callsign").Distinct())
+        Search("Callsign", "Contains", "KLM", "DLH")
+        Assert.Equal({"KLM1023"}, Shown("Callsign").Distinct())
+    End Sub
+
+    <Fact>
     Public Sub InvalidExpression_ShowsTheErrorAndKeepsTheGrid()
         Using watcher As New MessageBoxWatcher()
             Search("Flight Level", "Equal", "abc")

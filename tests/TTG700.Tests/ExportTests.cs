@@ -54,7 +54,10 @@ namespace TTG700.Tests
             Assert.Equal(3, session.Rows.Count);
             Assert.Equal(51.99, session.Rows[0]["floatValue"]);
             Assert.Equal(42L, session.Rows[2]["intValue"]);
-            Assert.Equal(18, Query(sdf, "SELECT * FROM UAT_EngRprtTbl").Rows.Count);
+            Assert.Equal(20, Query(sdf, "SELECT * FROM UAT_EngRprtTbl").Rows.Count);
+            // NULL in an int column of the source stays NULL.
+            Assert.Equal(DBNull.Value, Query(sdf, "SELECT bckgrd FROM MasterData WHERE SquitterID = 27").Rows[0][0]);
+            Assert.Equal(DBNull.Value, Query(sdf, "SELECT MaskId FROM UAT_EngRprtTbl WHERE pk = 19").Rows[0][0]);
             Assert.Equal(12, Query(sdf, "SELECT * FROM UAT_RptColumns").Rows.Count);
         }
 
@@ -68,6 +71,28 @@ namespace TTG700.Tests
             ReportingExportData.databaseFile = sdf;
             ReportingExportData.ExportData();
             AssertSampleExport(sdf);
+
+            // A source that cannot be read ends the export with its error.
+            ReportingExportData.ConnectionString = SampleDatabase.SourceConnection.Replace("TPGE", "NOSUCHCATALOG");
+            Assert.ThrowsAny<Exception>(() => ReportingExportData.ExportData());
+        }
+
+        [Fact]
+        public void ExportReport_WritesTheVisibleColumnsAndLeavesTheTable()
+        {
+            DataTable dt = new DataTable();
+            dt.Columns.Add("RawData");
+            dt.Columns.Add("Hidden");
+            dt.Rows.Add("0A3F", "x");
+            DataGridView dgd = new DataGridView();
+            dgd.Columns.Add("RawData", "RawData");
+            dgd.Columns.Add("Hidden", "Hidden");
+            dgd.Columns["Hidden"].Visible = false;
+            string file = Path.Combine(SampleDatabase.NewFolder(), "page.csv");
+            UtilityCode.ExportReport(dt, dgd, file, ",", new ToolStripProgressBar());
+            UtilityCode.ExportReport(dt, dgd, file, ",", new ToolStripProgressBar());
+            Assert.Equal(new[] { "RawData", "0x0A3F" }, File.ReadAllLines(file));
+            Assert.Equal("0A3F", dt.Rows[0]["RawData"]);
         }
 
         [Fact]
@@ -108,6 +133,8 @@ namespace TTG700.Tests
             // A second run replaces the file that the first wrote.
             Assert.True(Task.Run(() => CreateMasterDetailsTables.PrepareTables()).Wait(120000));
             Assert.Equal(500, Query(sdf, "SELECT SquitterID FROM MasterData").Rows.Count);
+            Assert.Equal(83, Query(sdf, "SELECT * FROM MSMessages").Rows.Count);
+            Assert.Equal(6, Query(sdf, "SELECT STARTBIT FROM MSMessages WHERE SQUITTER = 'UF4 Surveillance Altitude Request' AND COLNAME = 'PC'").Rows[0][0]);
         }
     }
 }

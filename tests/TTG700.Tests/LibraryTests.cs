@@ -36,6 +36,11 @@ namespace TTG700.Tests
             source = atg.GetBinFormat("5D4840D6", 32) + new string('0', 24);
             atg.Encoding_ByMode(msktype.DFModeS56Bits, 56, 0x4840D6, ref source, ref msg, ref ppi);
             Assert.Equal(0xF8740Fu, ppi);
+            // Any other 56-bit type gets the same parity, not the ppi passed in.
+            source = atg.GetBinFormat("5D4840D6", 32) + new string('0', 24);
+            ppi = 0;
+            atg.Encoding_ByMode(msktype.BDS, 56, 0x4840D6, ref source, ref msg, ref ppi);
+            Assert.Equal(0xF8740Fu, ppi);
 
             // An interrogation's address/parity field depends on the address.
             source = atg.GetBinFormat("20001838", 32) + new string('0', 24);
@@ -80,6 +85,7 @@ namespace TTG700.Tests
             // Above 50175 ft the Gillham code is used.
             Assert.Equal(atg.CalculateGilhamAC(60000, true), atg.CalculateAC(60000, true));
             Assert.Equal(60000, atg.DecodedAC(atg.CalculateGilhamAC(60000, true), true));
+            Assert.Equal(60000, atg.DecodedAltitude(atg.CalculateAltitude(60000, true), true));
             Assert.Equal(0, atg.DecodedAltitude(0xC38, false));
             Assert.Equal(0, atg.DecodedAC(0, true));
         }
@@ -272,6 +278,9 @@ namespace TTG700.Tests
             Assert.Equal("0102030405060708AB", row["Auxiliary"]);
             Assert.Equal("A1B2C3", row["Address"]);
             Assert.Equal("T1", row["TimeStamp"]);
+            // Layout 497: a 64-bit field off a byte boundary spans nine bytes.
+            decoder.decodeFrameIntoReport("T2", "UAT ADS-B Long", "Ant1", "00" + LongFrame.Substring(2), ref report);
+            Assert.Equal("020406080A0C0E11", report.Rows[1]["Auxiliary"]);
             cn.Close();
         }
     }

@@ -58,7 +58,8 @@ namespace TTG700.Tests
         {
             string[] lines = Export("DF18");
             Assert.All(lines, l => Assert.StartsWith("DF18", l.Split(',')[2]));
-            Assert.Contains("Lat=51.999967,Lon=4.500000,Alt=10000,Vel=112 knots <= GS < 144 knots,Track=110", lines.First(l => l.Contains("DF18 Coarse Position")));
+            // The second coarse message is read ahead by its own odd/even bit; heading code 4 is 45 degrees.
+            Assert.Contains("Lat=51.999967,Lon=4.500000,Alt=10000,Vel=112 knots <= GS < 144 knots,Track=45", lines.First(l => l.Contains("DF18 Coarse Position")));
             Assert.Contains("Lat=52.257202,Lon=3.919373,Alt=38000", Line(lines, "9040621D58C382D690C8AC2863A7"));
             Assert.Contains("Lat=52.323040,Lon=4.730473,Vel=19.000", Line(lines, "904841753AAB238733C8CD4020B1"));
         }
@@ -88,8 +89,9 @@ namespace TTG700.Tests
         {
             string[] lines = Export("UF_DF16");
             Assert.Equal(new[] { "UF16 ACAS", "UF16 RA Broadcast", "DF16" }, lines.Select(l => l.Split(',')[2]));
-            // With an AP column the text is cut at the delimiter before AP, keeping the value in front of it whole.
-            Assert.EndsWith(",0x804186B830000000000000000000,AA=4840D6", lines[2]);
+            // With an AP column the text is cut at the delimiter before AP, keeping the value in front of it
+            // whole and Ant after it.
+            Assert.EndsWith(",0x804186B830000000000000000000,AA=4840D6,Ant=Ant1", lines[2]);
         }
 
         [Fact]

@@ -158,7 +158,9 @@ INSERT INTO UAT_EngRprtTbl (pk, MaskId, startBit, maxBits, codingId, FORMAT, nam
 (15, 496, 1, 5, 0, 'D', 'Payload Type', 2),
 (16, 496, 9, 24, 0, 'H', 'Address', 1),
 (17, 496, 145, 48, 102, 'D', 'Call Sign', 10),
-(18, 496, 201, 72, 0, 'H', 'Auxiliary', 11);
+(18, 496, 201, 72, 0, 'H', 'Auxiliary', 11),
+(19, NULL, 1, 5, 0, 'D', 'Payload Type', 2),
+(20, 497, 202, 64, 0, 'H', 'Auxiliary', 11);
 INSERT INTO Squitter (SquitterID, maskId, typeName, AA, Ant, Data, timeStamp, bckgrd, size) VALUES
 (1, 1, 'UUT Reply', '40621D', 'Ant1', '8D40621D58C382D690C8AC2863A7', 'T08:14:08.000000', 0, 112),
 (2, 1, 'UUT Reply', '40621D', 'Ant1', '8D40621D58C386435CC412692AD6', 'T08:14:08.001001', 0, 112),
@@ -168,7 +170,7 @@ INSERT INTO Squitter (SquitterID, maskId, typeName, AA, Ant, Data, timeStamp, bc
 (6, 4, 'UUT Reply', '485020', 'Ant1', '8D485020994409940838175B284F', 'T08:14:08.005005', 0, 112),
 (7, 5, 'UUT Reply', 'A05F21', 'Ant1', '8DA05F219B06B6AF189400CBC33F', 'T08:14:08.006006', 0, 112),
 (8, 6, 'UUT Reply', 'ABC123', 'Ant1', '92ABC123006F050AAAB733000000', 'T08:14:08.007007', 0, 112),
-(9, 6, 'UUT Reply', 'ABC123', 'Ant1', '92ABC123006F050B85B700000000', 'T08:14:08.008008', 0, 112),
+(9, 6, 'UUT Reply', 'ABC123', 'Ant1', '92ABC123006F020B85B700000000', 'T08:14:08.008008', 0, 112),
 (10, 7, 'UUT Reply', '40621D', 'Ant2', '9040621D58C382D690C8AC2863A7', 'T08:14:08.009009', 0, 112),
 (11, 7, 'UUT Reply', '40621D', 'Ant2', '9040621D58C386435CC412692AD6', 'T08:14:09.000010', 0, 112),
 (12, 8, 'UUT Reply', '484175', 'Ant2', '904841753AAB238733C8CD4020B1', 'T08:14:09.001011', 0, 112),
@@ -186,7 +188,7 @@ INSERT INTO Squitter (SquitterID, maskId, typeName, AA, Ant, Data, timeStamp, bc
 (24, 19, 'TTG Interrogation', '4840D6', 'GenA', 'A8A0000020000000000000000000', 'T08:14:10.003023', 0, 112),
 (25, 20, 'UUT Reply', '4840D6', 'Ant1', 'A20926B800000000000000000000', 'T08:14:10.004024', 0, 112),
 (26, 21, 'UUT Reply', '4840D6', 'Ant1', 'A8207ABC00000000000000000000', 'T08:14:10.005025', 0, 112),
-(27, 22, 'UUT Reply', '', 'Ant1', '0A3F', 'T08:14:10.006026', 0, 16),
+(27, 22, 'UUT Reply', '', 'Ant1', '0A3F', 'T08:14:10.006026', NULL, 16),
 (28, 23, 'UUT UAT ADS-B', 'A1B2C3', 'Ant1', '00A1B2C349F4A00666661B98029400000000', 'T08:14:10.007027', 0, 144),
 (29, 24, 'UUT UAT ADS-B', 'A1B2C3', 'Ant1', '08A1B2C30000000000000000000000000000003F3ED03184000102030405060708AB', 'T08:14:10.008028', 0, 272);
 INSERT INTO Squitter (SquitterID, maskId, typeName, AA, Ant, Data, timeStamp, bckgrd, size)
