@@ -41,9 +41,6 @@ namespace RenvaVik
         /// </summary>
         public double RefLat;
 
-		// Variables
-        const int NZ = 15;
-        const int NB = 17;
         /// <summary>
         /// Largest altitude a 25-ft binary code can hold: 2047 * 25 - 1000 = 50175. Above it,
         /// Gillham encoding is used.
@@ -82,10 +79,8 @@ namespace RenvaVik
             for (byte j = 1; j < 59; j++)
                 this.latitudetable[j] = 180.0 / Math.PI * Math.Acos(Math.Sqrt((1 - Math.Cos(Math.PI / 30)) / (1 - Math.Cos(2 * Math.PI / (j + 1)))));
 
-            // Index 17 is written through NB and index 15 through NZ; those constants are also
-            // used elsewhere as bit counts. Indices 12 and 13 are never assigned and keep the
-            // enum's default value.
-            this.matchwithTTG[NB] = msktype.ATCRBSModeCOnlyAllCall;
+            // Indices 12 and 13 are never assigned and keep the enum's default value.
+            this.matchwithTTG[17] = msktype.ATCRBSModeCOnlyAllCall;
             this.matchwithTTG[20] = msktype.ATCRBSModeCOnlyAllCall;
             this.matchwithTTG[19] = msktype.ATCRBSModeCOnlyAllCall;
             this.matchwithTTG[22] = msktype.ATCRBSModeCOnlyAllCall;
@@ -104,7 +99,7 @@ namespace RenvaVik
             this.matchwithTTG[14] = msktype.ATCRBSModeCOnlyAllCall;
 
             this.matchwithTTG[21] = msktype.ATCRBSModeCOnlyAllCall;
-            this.matchwithTTG[NZ] = msktype.ATCRBSModeC;
+            this.matchwithTTG[15] = msktype.ATCRBSModeC;
             this.matchwithTTG[5] = msktype.ATCRBSModeCOnlyAllCall;
             this.matchwithTTG[8] = msktype.UFInterrogation112Bits;
             this.matchwithTTG[11] = msktype.UFInterrogation56Bits;
@@ -459,7 +454,7 @@ namespace RenvaVik
             {
                 // Bits are read most significant first: bit i of the message is bit (15 - i % 16)
                 // of word i / 16, so bit 0 is the top bit of data[0].
-                ushort D = (ushort)((data[(i / 16)] >> ((int)NZ - i % 16)) & 1);
+                ushort D = (ushort)((data[(i / 16)] >> (15 - i % 16)) & 1);
                 // Parity of the register taps plus the incoming data bit. The taps (bits 0-11, 13,
                 // 20, 23) form the 24-bit generator feedback.
                 ri = (Shift & 1) + ((Shift & 2) >> 1) + ((Shift & 4) >> 2) + ((Shift & 8) >> 3) + ((Shift & 16) >> 4) +
@@ -500,7 +495,7 @@ namespace RenvaVik
             pi = 0;
             for (i = 0; i < 112; i++)
             {
-                ushort D = (ushort)((data[(i / 16)] >> ((int)NZ - i % 16)) & 1);
+                ushort D = (ushort)((data[(i / 16)] >> (15 - i % 16)) & 1);
                 ri = (Shift & 1) + ((Shift & 2) >> 1) + ((Shift & 4) >> 2) + ((Shift & 8) >> 3) + ((Shift & 16) >> 4) +
                         ((Shift & 32) >> 5) + ((Shift & 64) >> 6) + ((Shift & 128) >> 7) + ((Shift & 256) >> 8) + ((Shift & 512) >> 9) + ((Shift & 1024) >> 10) +
                             ((Shift & 2048) >> 11) + ((Shift & 8192) >> 13) + ((Shift & 1048576) >> 20) + ((Shift & 8388608) >> 23) + D;
@@ -537,7 +532,7 @@ namespace RenvaVik
             pi = 0;
             for (i = 0; i < 56; i++)
             {
-                ushort D = (ushort)((data[(i / 16)] >> ((int)NZ - i % 16)) & 1);
+                ushort D = (ushort)((data[(i / 16)] >> (15 - i % 16)) & 1);
                 ri = (Shift & 1) + ((Shift & 2) >> 1) + ((Shift & 4) >> 2) + ((Shift & 8) >> 3) + ((Shift & 16) >> 4) +
                         ((Shift & 32) >> 5) + ((Shift & 64) >> 6) + ((Shift & 128) >> 7) + ((Shift & 256) >> 8) + ((Shift & 512) >> 9) + ((Shift & 1024) >> 10) +
                             ((Shift & 2048) >> 11) + ((Shift & 8192) >> 13) + ((Shift & 1048576) >> 20) + ((Shift & 8388608) >> 23) + D;
@@ -575,7 +570,7 @@ namespace RenvaVik
             pi = 0;
             for (i = 0; i < 56; i++)
             {
-                ushort D = (ushort)((data[(i / 16)] >> ((int)NZ - i % 16)) & 1);
+                ushort D = (ushort)((data[(i / 16)] >> (15 - i % 16)) & 1);
                 ri = (Shift & 1) + ((Shift & 2) >> 1) + ((Shift & 4) >> 2) + ((Shift & 8) >> 3) + ((Shift & 16) >> 4) +
                         ((Shift & 32) >> 5) + ((Shift & 64) >> 6) + ((Shift & 128) >> 7) + ((Shift & 256) >> 8) + ((Shift & 512) >> 9) + ((Shift & 1024) >> 10) +
                             ((Shift & 2048) >> 11) + ((Shift & 8192) >> 13) + ((Shift & 1048576) >> 20) + ((Shift & 8388608) >> 23) + D;
@@ -779,11 +774,9 @@ namespace RenvaVik
         private static void ecef2lla(double ecefPosX, double ecefPosY, double ecefPosZ, ref double latitude, ref double longitude)
         {
             double majorAxis = 3443.918466522678;
-            // Holds the same value used as flattening in lla2ecef, so the minor axis below is a(1
-            // - f).
-            double majorEccentricitysq = 0.0033528106647474805;
-            double minorEccentricitySq = 2d * majorEccentricitysq - majorEccentricitysq * majorEccentricitysq;
-            double minorAxis = majorAxis * (1 - majorEccentricitysq);
+            double flattening = 0.0033528106647474805;
+            double Ecc = 2d * flattening - flattening * flattening;
+            double minorAxis = majorAxis * (1 - flattening);
             double secondEccentricitySquared = (majorAxis * majorAxis - minorAxis * minorAxis) / (minorAxis * minorAxis);
             double p = Math.Sqrt(ecefPosX * ecefPosX + ecefPosY * ecefPosY);
             // One-step closed-form latitude using an auxiliary angle. Longitude and latitude are
@@ -793,7 +786,7 @@ namespace RenvaVik
             double cosTheta = Math.Cos(theta);
 
             longitude = Math.Atan2(ecefPosY, ecefPosX);
-            latitude = Math.Atan2(ecefPosZ + secondEccentricitySquared * minorAxis * sinTheta * sinTheta * sinTheta, p - minorEccentricitySq * majorAxis * cosTheta * cosTheta * cosTheta);
+            latitude = Math.Atan2(ecefPosZ + secondEccentricitySquared * minorAxis * sinTheta * sinTheta * sinTheta, p - Ecc * majorAxis * cosTheta * cosTheta * cosTheta);
         }
 
         /// <summary>
@@ -886,8 +879,8 @@ namespace RenvaVik
             
             double dx, dy, dz, xe, ye, ze, zd;
 
-            double north_lat = lat * Deg2Rad;
-            double north_lon = lon * Deg2Rad;
+            double target_lat = lat * Deg2Rad;
+            double target_lon = lon * Deg2Rad;
 
             double lat1 = (OwnLatitude) * Deg2Rad;
             double long1 = (OwnLongitude) * Deg2Rad;    // we assume radar latitude longitude.
@@ -896,7 +889,7 @@ namespace RenvaVik
 
             lla2ecef(lat1, long1, alt, ref x1, ref y1, ref z1);
 
-            lla2ecef(north_lat, north_lon, alt, ref x2, ref y2, ref z2);
+            lla2ecef(target_lat, target_lon, alt, ref x2, ref y2, ref z2);
 
             // The difference is own minus target, so the vector points from target to own. The 180
             // added to the bearing below turns it around.
@@ -1007,7 +1000,7 @@ namespace RenvaVik
                         // Removes bit 4 to close up the 11-bit count. Code 0xD4 gives count 0x64 =
                         // 100, so 100 * 25 - 1000 = 1500 ft.
                         value = (uint)(((value & 0xFE0) >> 1) | (value & 0xF));
-                        returnvalue = (double)((value) * 25.0 - 1000);
+                        returnvalue = value * 25.0 - 1000;
                     }
                     else
                     {
@@ -1037,11 +1030,11 @@ namespace RenvaVik
             uint A, B, C, D;
             int i;
             uint temp;
-            uint[] Zeta2 = {0, 400 };
-            uint[] Zeta4 = { 100, 300 };
-            uint[] Zeta1 = { 200, 200 };
-            uint[] DzetaH1 = { 300, 100 };
-            uint[] DzetaH2 = { 400, 0 };
+            uint[] B2 = {0, 400 };
+            uint[] B4 = { 100, 300 };
+            uint[] B1 = { 200, 200 };
+            uint[] C1 = { 300, 100 };
+            uint[] D1 = { 400, 0 };
             double returnvalue = 0;
 
             // Scatters the 13-bit field into the Gillham bit order used below.
@@ -1069,19 +1062,19 @@ namespace RenvaVik
             switch (B)
             {
                 case 1:
-                    returnvalue = Zeta2[temp];
+                    returnvalue = B2[temp];
                     break;
                 case 2:
-                    returnvalue = Zeta1[temp];
+                    returnvalue = B1[temp];
                     break;
                 case 3:
-                    returnvalue = Zeta4[temp];
+                    returnvalue = B4[temp];
                     break;
                 case 4:
-                    returnvalue = DzetaH2[temp];
+                    returnvalue = D1[temp];
                     break;
                 case 6:
-                    returnvalue = DzetaH1[temp];
+                    returnvalue = C1[temp];
                     break;
             }
 
@@ -1103,8 +1096,8 @@ namespace RenvaVik
                 if ((value != 0x00))
                 {
 
-                    byte AlCode = (byte)((value & 0x10) >> 4);
-                    if (AlCode == 1)
+                    byte fq_bit = (byte)((value & 0x10) >> 4);
+                    if (fq_bit == 1)
                     {
                         // Two removals: first bit 4 (Q), then original bit 6. This reverses the
                         // insertion done in CalculateAC. Code 0x194 gives 0xC4, then 0x64 = 100,
@@ -1458,7 +1451,7 @@ namespace RenvaVik
         public double VHFDecoding(uint data)
         {
             // Value in MHz with 1 kHz steps: 500 gives 118.5.
-            double returnvalue = 118 + ((double)data) * 0.001;
+            double returnvalue = 118 + data * 0.001;
             return returnvalue;
         }
         
@@ -1573,12 +1566,12 @@ namespace RenvaVik
         {
             double returnvalue = 0;
             // A characterfield other than 0 or 1 yields 0.
-            if (characterfield == (byte)0)
+            if (characterfield == 0)
             {
                 returnvalue = TwoOctalCodeDecoding(data);
             }
 
-            if (characterfield == (byte)1)
+            if (characterfield == 1)
             {
                 returnvalue = FourOctalCodeDecoding(data);
             }
@@ -1815,7 +1808,7 @@ namespace RenvaVik
             if (type == TypeAirborne)
             {
                 //yz0Airborne
-                returnvalue = (uint) Math.Floor((Math.Pow(2, 17) * (value % 6) / 6) + 0.5) & 0x3FFFF;
+                returnvalue = (uint) Math.Floor((Math.Pow(2, 17) * (value % DLat0) / DLat0) + 0.5) & 0x3FFFF;
                 if (returnvalue != 0x20000)
                 {
                     returnvalue = returnvalue & 0x1FFFF;
@@ -1824,7 +1817,7 @@ namespace RenvaVik
             else
             {
                 // Surface positions use 19 bits of resolution over the same zone.
-                returnvalue = (uint)Math.Floor((Math.Pow(2, 19) * (value % 6) / 6) + 0.5) & 0xFFFFF;
+                returnvalue = (uint)Math.Floor((Math.Pow(2, 19) * (value % DLat0) / DLat0) + 0.5) & 0xFFFFF;
                 if (returnvalue != 0x80000)
                 {
                     returnvalue = returnvalue & 0x7FFFF;
@@ -1896,26 +1889,26 @@ namespace RenvaVik
         {
             int i, Nz;
             double Tlat;
-            uint XZ0;
+            uint YZ0;
             uint returnvalue;
 
             Nz = 0;
 
-            if (type == 1)
+            if (type == TypeAirborne)
             {
                 // Rebuilds the latitude a receiver would decode from RefLat. The zone count then
                 // comes from that decoded value, so both ends agree near zone boundaries.
-                XZ0 = (uint)Math.Floor((Math.Pow(2, 17) * (RefLat % 6) / 6) + 0.5) & 0x3FFFF;
-                if (XZ0 != 0x20000)
-                    XZ0 = XZ0 & 0x1FFFF;
-                Tlat = 6 * (XZ0 / Math.Pow(2, 17) + Math.Floor(RefLat / 6));
+                YZ0 = (uint)Math.Floor((Math.Pow(2, 17) * (RefLat % DLat0) / DLat0) + 0.5) & 0x3FFFF;
+                if (YZ0 != 0x20000)
+                    YZ0 = YZ0 & 0x1FFFF;
+                Tlat = DLat0 * (YZ0 / Math.Pow(2, 17) + Math.Floor(RefLat / DLat0));
             }
             else
             {
-                XZ0 = (uint)Math.Floor((Math.Pow(2, 19) * (RefLat % 6) / 6) + 0.5) & 0xFFFFF;
-                if (XZ0 != 0x80000)
-                    XZ0 = XZ0 & 0x7FFFF;
-                Tlat = 6 * (XZ0 / Math.Pow(2, 19) + Math.Floor(RefLat / 6));
+                YZ0 = (uint)Math.Floor((Math.Pow(2, 19) * (RefLat % DLat0) / DLat0) + 0.5) & 0xFFFFF;
+                if (YZ0 != 0x80000)
+                    YZ0 = YZ0 & 0x7FFFF;
+                Tlat = DLat0 * (YZ0 / Math.Pow(2, 19) + Math.Floor(RefLat / DLat0));
             }
 
             if (Math.Abs(Tlat) >= 90)
@@ -1933,7 +1926,7 @@ namespace RenvaVik
             // An even frame uses all NL zones, e.g. 59 zones of about 6.1 deg at the equator.
             double Dlong = 360.0 / Nz;
 
-            if (type == 1)
+            if (type == TypeAirborne)
             {
                 // Both branches mask to 17 bits, as the latitude encoders do.
                 returnvalue = ((uint)Math.Floor(Math.Pow(2, 17) * (longit % Dlong) / Dlong + 0.5)) & 0x1FFFF;
@@ -1956,24 +1949,24 @@ namespace RenvaVik
         {
             int i, Nz;
             double Tlat;
-            uint XZ0;
+            uint YZ0;
             uint returnvalue;
 
             Nz = 0;
 
-            if (type == 1)
+            if (type == TypeAirborne)
             {
-                XZ0 = (uint)Math.Floor((Math.Pow(2, 17) * (RefLat % DLat1) / DLat1) + 0.5) & 0x3FFFF;
-                if (XZ0 != 0x20000)
-                    XZ0 = XZ0 & 0x1FFFF;
-                Tlat = DLat1 * (XZ0 / Math.Pow(2, 17) + Math.Floor(RefLat / DLat1));
+                YZ0 = (uint)Math.Floor((Math.Pow(2, 17) * (RefLat % DLat1) / DLat1) + 0.5) & 0x3FFFF;
+                if (YZ0 != 0x20000)
+                    YZ0 = YZ0 & 0x1FFFF;
+                Tlat = DLat1 * (YZ0 / Math.Pow(2, 17) + Math.Floor(RefLat / DLat1));
             }
             else
             {
-                XZ0 = (uint)Math.Floor((Math.Pow(2, 19) * (RefLat % DLat1) / DLat1) + 0.5) & 0xFFFFF;
-                if (XZ0 != 0x80000)
-                    XZ0 = XZ0 & 0x7FFFF;
-                Tlat = DLat1 * (XZ0 / Math.Pow(2, 19) + Math.Floor(RefLat / DLat1));
+                YZ0 = (uint)Math.Floor((Math.Pow(2, 19) * (RefLat % DLat1) / DLat1) + 0.5) & 0xFFFFF;
+                if (YZ0 != 0x80000)
+                    YZ0 = YZ0 & 0x7FFFF;
+                Tlat = DLat1 * (YZ0 / Math.Pow(2, 19) + Math.Floor(RefLat / DLat1));
             }
 
             if (Math.Abs(Tlat) >= 90)
@@ -1999,7 +1992,7 @@ namespace RenvaVik
             }
 
 
-            if (type == 1)
+            if (type == TypeAirborne)
             {
                 returnvalue = ((uint)Math.Floor((Math.Pow(2, 17) * (longit % Dlong) / Dlong) + 0.5)) & 0x1FFFF;
             }
@@ -2085,7 +2078,7 @@ namespace RenvaVik
         public uint VHFEncoding(double data)
         {
             // Inverse of VHFDecoding: 118.5 MHz gives 500, truncated.
-            uint returnvalue = (uint) ( ((double)data - 118) / 0.001);
+            uint returnvalue = (uint)((data - 118) / 0.001);
             return returnvalue;
         }
 
@@ -2097,7 +2090,7 @@ namespace RenvaVik
         public byte IdentEncoding(byte character)
         {
             // Keeps the low 6 bits: 'A' (65) gives 1. This is the inverse of IdentDecoding.
-            return (byte)((byte)character & 0x3F);
+            return (byte)(character & 0x3F);
         }
 
        
@@ -2213,7 +2206,7 @@ namespace RenvaVik
             // characterfield 0, only the first two characters are used.
             string tmpvalue = data.ToString();
 
-            if (characterfield == (byte)0)
+            if (characterfield == 0)
             {
                 if (tmpvalue.Length > 2)
                 {
