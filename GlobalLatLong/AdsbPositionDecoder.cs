@@ -20,8 +20,8 @@ namespace GlobalLatLong
         {
             double[] latLong = new double[3];
             uint lat0, lon0, lat1, lon1;
-            byte[] bytearray1 = new byte[14];
-            byte[] bytearray2 = new byte[14];
+            byte[] bytearray1;
+            byte[] bytearray2;
             double DlatEven, DlatOdd;
             uint LAT_ZONE_NLAT;       // number of zones  
             int j;
@@ -50,7 +50,7 @@ namespace GlobalLatLong
 
             // Bit 0x04 of byte 6 is read as the odd/even flag of the first message; the second
             // message is taken to be of the other kind without being checked.
-            FlagIsOdd = !((bytearray1[6] & 4) == 0) ? FlagIsOdd = true : FlagIsOdd = false;
+            FlagIsOdd = (bytearray1[6] & 4) != 0;
 
             // parse raw values of BYTE1.[6,7,8], BYTE2.[6,7,8], and construct LAT_EVEN and LAT_ODD;
             // construct LON_EVEN and LON_ODD, considering the case when the first message received
@@ -78,7 +78,7 @@ namespace GlobalLatLong
 
             // C# % keeps the sign of j, so a negative j gives a negative term here; the wrap below
             // folds the result back into range.
-            rlatEven = (double)(DlatEven * (j % 60 + lat0 / Math.Pow(2.0, 17)));
+            rlatEven = DlatEven * (j % 60 + lat0 / Math.Pow(2.0, 17));
 
             // Values at or past 270 degrees stand for southern latitudes and are shifted down by a
             // full turn, e.g. 355.5 becomes -4.5.
@@ -87,7 +87,7 @@ namespace GlobalLatLong
             else if (rlatEven <= -270.0) 
                 rlatEven += 360.0;
 
-            rlatOdd = (double)(DlatOdd * (j % 59 + lat1 / Math.Pow(2.0, 17)));
+            rlatOdd = DlatOdd * (j % 59 + lat1 / Math.Pow(2.0, 17));
 
             if (rlatOdd >= 270.0) 
                 rlatOdd -= 360.0;
@@ -101,14 +101,14 @@ namespace GlobalLatLong
             NL_1 = (uint)(2.0 * Math.PI / Math.Acos(1 - (1 - Math.Cos(Math.PI / (2 * LAT_ZONE_NLAT))) / Math.Pow(Math.Cos(Math.PI * rlatOdd / 180.0), 2.0)));
 
             // The zone count is held at least 1 so the zone widths below never divide by zero.
-            NL_2 = ((int)NL) >= 1 ? NL_2 = NL : NL_2 = 1;
+            NL_2 = ((int)NL) >= 1 ? NL : 1;
 
             // The odd longitude grid uses one zone fewer than NL, again held at least 1.
-            NL_low = ((int)(NL_1 - 1)) >= 1 ? NL_low = (int)(NL_1 - 1) : NL_low = 1;
+            NL_low = ((int)(NL_1 - 1)) >= 1 ? (int)(NL_1 - 1) : 1;
 
-            DlonEven = (double)(360.0 / (NL_2));
+            DlonEven = 360.0 / (NL_2);
 
-            DlonOdd = (double)(360.0 / (NL_low));
+            DlonOdd = 360.0 / (NL_low);
 
             // NL is the even-latitude zone count and NL_1 the odd one. The product is taken in
             // uint and then cast to int, so a negative difference wraps and comes back as a
@@ -117,13 +117,13 @@ namespace GlobalLatLong
 
             mOdd = (int)(Math.Floor((int)(lon0 * (NL_1 - 1) - lon1 * NL_1) / Math.Pow(2.0, 17) + 0.5));
 
-            rlonEven = (double)(DlonEven * (m % NL_2 + lon0 / Math.Pow(2.0, 17)));
+            rlonEven = DlonEven * (m % NL_2 + lon0 / Math.Pow(2.0, 17));
             if (rlonEven >= 180.0) 
                 rlonEven -= 360.0;
             else if (rlonEven < -180.0) 
                 rlonEven += 360.0;
 
-            rlonOdd = (double)(DlonOdd * (mOdd % NL_low + lon1 / Math.Pow(2.0, 17)));
+            rlonOdd = DlonOdd * (mOdd % NL_low + lon1 / Math.Pow(2.0, 17));
             if (rlonOdd >= 180.0) 
                 rlonOdd -= 360.0;
             else if (rlonOdd < -180.0) 
@@ -180,8 +180,7 @@ namespace GlobalLatLong
             // The input must be at least 28 characters or indexing throws. Only digits and
             // upper-case A-F decode correctly; lower-case hex gives wrong bytes with no error.
             byte[] retValue = new byte[14];
-            byte[] cText = new byte[28];
-            cText = System.Text.Encoding.ASCII.GetBytes(text);
+            byte[] cText = System.Text.Encoding.ASCII.GetBytes(text);
             for (int k = 0; k < 14; k++)
             {
                 retValue[k] =0;
@@ -283,8 +282,8 @@ namespace GlobalLatLong
         {
             double[] latLong = new double[3];
             uint LAT_ZONE_NLAT, lat0, lon0, lat1, lon1;
-            byte[] bytearray1 = new byte[14];
-            byte[] bytearray2 = new byte[14];
+            byte[] bytearray1;
+            byte[] bytearray2;
             double DlatEven, DlatOdd, DlonEven, DlonOdd;
             int j;
             double rlatEven, rlatOdd, rlonEven, rlonOdd;
@@ -307,7 +306,7 @@ namespace GlobalLatLong
             DlatEven = 1.5;
             DlatOdd = 1.5254237288135593;
 
-            FlagIsOdd = !((bytearray1[6] & 4) == 0) ? FlagIsOdd = true : FlagIsOdd = false;
+            FlagIsOdd = (bytearray1[6] & 4) != 0;
 
             // parse raw values of BYTE1.[6,7,8], BYTE2.[6,7,8], and construct LAT_EVEN and LAT_ODD;
             // construct LON_EVEN and LON_ODD, considering the case when the first message received
@@ -329,7 +328,7 @@ namespace GlobalLatLong
 
             j = (int)(Math.Floor((59.0 * lat0 - 60.0 * lat1) / Math.Pow(2.0, 17) + 0.5));
 
-            rlatEven = (double)(DlatEven * (j % 60.0 + lat0 / Math.Pow(2.0, 17)));
+            rlatEven = DlatEven * (j % 60.0 + lat0 / Math.Pow(2.0, 17));
 
             // A surface fix is only unique within 90 degrees, so the receiver's own hemisphere
             // picks the answer, e.g. 30.0 becomes -60.0 when own_lat is negative. An own_lat of
@@ -340,7 +339,7 @@ namespace GlobalLatLong
                 if (own_lat > 0.0 && rlatEven < 0.0)
                     rlatEven += 90.0;
 
-            rlatOdd = (double)(DlatOdd * (j % 59.0 + lat1 / Math.Pow(2.0, 17)));
+            rlatOdd = DlatOdd * (j % 59.0 + lat1 / Math.Pow(2.0, 17));
 
             if (own_lat < 0.0 && rlatOdd > 0.0) // part of PFIX
                 rlatOdd -= 90.0;
@@ -352,25 +351,25 @@ namespace GlobalLatLong
 
             NL_1 = (uint)(2.0 * Math.PI / Math.Acos(1 - (1 - Math.Cos(Math.PI / (2 * LAT_ZONE_NLAT))) / Math.Pow(Math.Cos(Math.PI * rlatOdd / 180.0), 2.0)));
 
-            NL_2 = NL >= 1 ? NL_2 = NL : NL_2 = 1;
+            NL_2 = NL >= 1 ? NL : 1;
 
             // NL_1 is unsigned; if it were 0, NL_1 - 1 would wrap to a huge value and pass this
             // check.
-            NL_low = (NL_1 - 1) >= 1 ? NL_low = (NL_1 - 1) : NL_low = 1;
+            NL_low = (NL_1 - 1) >= 1 ? (NL_1 - 1) : 1;
 
             // Surface longitude zones also span 90 degrees in total, a quarter of the airborne
             // width.
-            DlonEven = (double)(90.0 / NL_2);
+            DlonEven = 90.0 / NL_2;
 
-            DlonOdd = (double)(90.0 / NL_low);
+            DlonOdd = 90.0 / NL_low;
 
             m = (int)(Math.Floor((int)(lon0 * (NL - 1) - lon1 * NL) / Math.Pow(2.0, 17) + 0.5));
 
             mOdd = (int)(Math.Floor((int)(lon0 * (NL_1 - 1) - lon1 * NL_1) / Math.Pow(2.0, 17) + 0.5));
 
-            rlonEven = (double)(DlonEven * (m % NL_2 + lon0 / Math.Pow(2.0, 17)));
+            rlonEven = DlonEven * (m % NL_2 + lon0 / Math.Pow(2.0, 17));
 
-            rlonOdd = (double)(DlonOdd * (mOdd % NL_low + lon1 / Math.Pow(2.0, 17)));
+            rlonOdd = DlonOdd * (mOdd % NL_low + lon1 / Math.Pow(2.0, 17));
 
             // The receiver's longitude quadrant chooses which 90 degree copy of the decoded
             // longitude is used. Both parities are shifted by the same amount, chosen from the
@@ -487,7 +486,7 @@ namespace GlobalLatLong
             {
                 // Track is 7 bits; each unit is 360/128 = 2.8125 degrees, e.g. 64 gives 180.000.
                 track = (ushort)((((ushort)(bytearray1[5] & 0x07)) << 4) | ((bytearray1[6] & 0xF0) >> 4));
-                movementValue = (double)(track * 360.0 / 128.0);
+                movementValue = track * 360.0 / 128.0;
                 sRetValue[3] = movementValue.ToString("0.000");
             }
             // sRetValue[3] is the ground track and is already done
