@@ -290,7 +290,7 @@ Public Class FilterUI
                                 Case "Equal"
                                     RowFilter &= " OR [" & dgdCriterias("Column", i).Value.ToString & "] = ('" & dgdCriterias(col_name, i).Value.ToString & "') AND "
                                 Case "Between"
-                                    If CType(dgdCriterias("Filter", i).Value.ToString, String) IsNot Nothing AndAlso CType(dgdCriterias(col_name, i).Value.ToString, String) IsNot Nothing AndAlso dgdCriterias("Filter", i).Value.ToString <> String.Empty AndAlso dgdCriterias(col_name, i).Value.ToString <> String.Empty Then
+                                    If dgdCriterias("Filter", i).Value.ToString IsNot Nothing AndAlso dgdCriterias(col_name, i).Value.ToString IsNot Nothing AndAlso dgdCriterias("Filter", i).Value.ToString <> String.Empty AndAlso dgdCriterias(col_name, i).Value.ToString <> String.Empty Then
                                         ' The range replaces this row's term and ends with "AND " like
                                         ' the other terms.
                                         RowFilter = RowFilter.Substring(0, rowStart) & "(" & _
