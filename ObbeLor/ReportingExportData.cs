@@ -273,13 +273,13 @@ namespace ObbeLor
                 // This is the page number passed as @lastId. It starts at 0 and goes up by one per
                 // call. The loop ends only when the procedure returns an empty result, so it must
                 // eventually return no rows.
-                int MyInt = 0;
+                int page = 0;
                 SqlParameter param = null;
                 while (true)
                 {
                     MyCommand.Parameters.Clear();
 
-                    param = new SqlParameter("@lastId", MyInt);
+                    param = new SqlParameter("@lastId", page);
 
                     MyCommand.Parameters.Add(param);
 
@@ -305,7 +305,7 @@ namespace ObbeLor
                         }
 
                     }
-                    MyInt++;
+                    page++;
                 }
 
                 // The result set is closed only on success. The finally block then closes both
