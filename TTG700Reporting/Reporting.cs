@@ -142,7 +142,7 @@ namespace TTG700Reporting
                             dtMessages = getMSVelocityDataTable();
                             dvCoarseGroundSpeed = UtilityCode.getDecodeCoarseGroundSpeedDataView();
                             PopulateOEDataTable();
-                            // Worked: "C:\Temp\MySDF.sdf" becomes "c:\temp\mysdf.csv", since the
+                            // Example: "C:\Temp\MySDF.sdf" becomes "c:\temp\mysdf.csv", since the
                             // whole path is lowercased before the replace.
                             outputFile = databaseFile.ToLower().Replace(".sdf", ".csv");
                             Success = true;
@@ -264,7 +264,7 @@ namespace TTG700Reporting
 
         /// <summary>
         /// A case-insensitive lookup that returns the name's index in reportTypes, or -1 when
-        /// unknown. Worked: "uat" gives 15.
+        /// unknown. Example: "uat" gives 15.
         /// </summary>
         private int getReportTypeArgument(string inputType)
         {
@@ -364,7 +364,7 @@ namespace TTG700Reporting
                     }
                 mnuRanges.Items.Add((x + 1).ToString() + " to " + top);
                 // Each fragment starts with " AND" and ends with a space because the report
-                // queries paste it straight between their WHERE condition and "order by". Worked:
+                // queries paste it straight between their WHERE condition and "order by". Example:
                 // 45000 rows give "1 to 20000", "20001 to 40000" and "40001 to 45000". The labels
                 // count rows while the fragments filter by ID, so the two agree when IDs run from
                 // 1 to the row count.
@@ -991,7 +991,7 @@ namespace TTG700Reporting
                                         dvfilter[0]["Even"] = row["Data"].ToString();
                                     
                                     // The loop stops right after storing the first message whose
-                                    // flag differs. Worked: current odd, then odd, odd, even: the
+                                    // flag differs. Example: current odd, then odd, odd, even: the
                                     // Odd slot ends with the last of those two odd rows, the Even
                                     // slot with the even one. If no later row exists, decoded
                                     // stays false and this row gets no position.
@@ -1190,7 +1190,7 @@ namespace TTG700Reporting
             foreach (DataRow row in dt.Rows)
             {
                 // Only the first two hex digits are converted, and Substring(5) keeps the last
-                // three of their eight bits. Worked: bits 01011101 leave 101, so CA = 5.
+                // three of their eight bits. Example: bits 01011101 leave 101, so CA = 5.
                 String strBin = UtilityCode.HexStringToBinaryString(row["Data"].ToString().Substring(0, 2));
                 strBin = strBin.Substring(5);
                 row["CA"] = Convert.ToInt32(strBin, 2);
@@ -1255,7 +1255,7 @@ namespace TTG700Reporting
             {
                 string strBin = UtilityCode.HexStringToBinaryString(row["Data"].ToString());
                 // Substring indexes are zero-based, so the "//9" style notes beside the columns
-                // count bits from 1. Worked: BDS bits 00010000 give 16, written "10" by X2.
+                // count bits from 1. Example: BDS bits 00010000 give 16, written "10" by X2.
                 string strRL = strBin.Substring(8, 1);
                 row["RL"] = Convert.ToInt32(strRL);
                 string strAQ = strBin.Substring(13, 1);
@@ -1432,7 +1432,7 @@ namespace TTG700Reporting
                     intMaxBits = (int)rDr["MaxBits"];
                     if ((rDr["Format"].ToString() == "D") || (rDr["Format"].ToString() == "L"))
                     {
-                        // StartBit in the layout rows counts from 1, hence the -1. Worked:
+                        // StartBit in the layout rows counts from 1, hence the -1. Example:
                         // StartBit 9 with MaxBits 4 reads Substring(8, 4). StartBit + MaxBits - 1
                         // must not exceed the bit string length.
                         long Value = Convert.ToInt64(strBin.Substring((int)intStartBit - 1, intMaxBits), 2);
@@ -2238,7 +2238,7 @@ namespace TTG700Reporting
                             (dtSource.Columns[x].ColumnName != "Ant/Gen"))
                         { 
                             // Ant, OddEven and timeStamp_Diff are collected apart and appended
-                            // after the decoded fields. Worked: a DF11 row gives
+                            // after the decoded fields. Example: a DF11 row gives
                             // "AA=ABC,CA=5,Ant=1,timeStamp_Diff=12" once the trailing delimiter is
                             // cut.
                             if ((dtSource.Columns[x].ColumnName == "Ant") || (dtSource.Columns[x].ColumnName == "OddEven") || (dtSource.Columns[x].ColumnName == "timeStamp_Diff"))
@@ -2704,7 +2704,7 @@ namespace TTG700Reporting
                 string strInValues = " ("; ;
                 for (int x = 0; x <= VelocityClassID.Count - 1; x++)
                     strInValues = strInValues + VelocityClassID[x].ToString() + ", ";
-                // Removes the final ", " before closing the list. Worked: ids 159 and 160 give "
+                // Removes the final ", " before closing the list. Example: ids 159 and 160 give "
                 // (159, 160)".
                 strInValues = strInValues.Substring(0, strInValues.Length - 2) + ")";
 
@@ -2730,11 +2730,8 @@ namespace TTG700Reporting
             string strBin = UtilityCode.HexStringToBinaryString(RawData);
             
             double intHE = 0;
-            byte biteHE = 0;
             double intHN = 0;
-            byte biteHN = 0;
             double intVR = 0;
-            byte biteVR = 0;
             string Value = "";
             bool success = true;
             bool noData = false;
@@ -2841,7 +2838,7 @@ namespace TTG700Reporting
                             intHN = HN_direction == 1 ? intHN * -1 : intHN;
                             atg.GetPolarFromRect(intHE, intHN, ref Speed, ref Track);
                             Results[0] = Speed.ToString();
-                            // Track is treated as radians here. Worked: π/2 gives 90 degrees.
+                            // Track is treated as radians here. Example: π/2 gives 90 degrees.
                             Track = Track * 180 / Math.PI;
                             Results[1] = Track.ToString();
                         }
@@ -2934,7 +2931,7 @@ namespace TTG700Reporting
 
         /// <summary>
         /// Raw 0 stays 0; any other raw value gives (raw - 1) * lsb, truncated toward zero by the
-        /// uint cast. Worked: raw 11 with lsb 64 gives 640, and raw 3 with lsb 0.5 gives 1.
+        /// uint cast. Example: raw 11 with lsb 64 gives 640, and raw 3 with lsb 0.5 gives 1.
         /// maxbits, low and high do not affect the result, and with status false the result is 0.
         /// </summary>
         public uint SubtractOneAndTimesByLSBDecoding(uint data, double lsb, byte maxbits, double low, double high, ref bool status)

@@ -298,7 +298,7 @@ namespace TTG700Reporting
         {
             DataTable dtRes = getTimeDiffDataTable(databaseFile);
   
-            checkFroMasterdataColum(databaseFile, "timeStamp_Diff");
+            checkForMasterdataColumn(databaseFile, "timeStamp_Diff");
 
             SqlCeConnection con = new SqlCeConnection();
             con.ConnectionString = "Data Source = " + databaseFile + ";Max Database Size = 2047;";
@@ -319,7 +319,7 @@ namespace TTG700Reporting
 
         }
 
-        private static void checkFroMasterdataColum(string databaseFile, string ColName)
+        private static void checkForMasterdataColumn(string databaseFile, string ColName)
         {
             SqlCeConnection con = new SqlCeConnection();
             con.ConnectionString = "Data Source = " + databaseFile + ";Max Database Size = 2047;";
