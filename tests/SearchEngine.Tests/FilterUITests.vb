@@ -1,4 +1,4 @@
-''' <summary>S4: FilterUI hosted on a form over a grid, as the reporting window hosts it.</summary>
+''' <summary>FilterUI hosted on a form over a grid, as the reporting window hosts it.</summary>
 Public Class FilterUITests
     Implements IDisposable
 

@@ -1,4 +1,4 @@
-''' <summary>S1 to S3: Form1 on the sample decoded log in tests/data/AsterixLog.</summary>
+''' <summary>Form1 on the sample decoded log in tests/data/AsterixLog.</summary>
 Public Class Form1Tests
     Implements IDisposable
 

@@ -11,7 +11,7 @@ using Xunit;
 
 namespace TTG700.Tests
 {
-    /// <summary>L4 and R26: the source database (TPGE stand-in) copied into .sdf files and CSV files.</summary>
+    /// <summary>The source database (TPGE stand-in) copied into .sdf files and CSV files.</summary>
     public class ExportTests
     {
         private static DataTable Query(string sdf, string sql)

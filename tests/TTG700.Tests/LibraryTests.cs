@@ -8,7 +8,7 @@ using Xunit;
 
 namespace TTG700.Tests
 {
-    /// <summary>L1: RenvaVik.atgcoding.</summary>
+    /// <summary>RenvaVik.atgcoding.</summary>
     public class AtgcodingTests
     {
         private readonly atgcoding atg = new atgcoding();
@@ -161,7 +161,7 @@ namespace TTG700.Tests
         }
     }
 
-    /// <summary>L2: GlobalLatLong.AdsbPositionDecoder.</summary>
+    /// <summary>GlobalLatLong.AdsbPositionDecoder.</summary>
     public class AdsbPositionDecoderTests
     {
         private const string AirEven = "8D40621D58C382D690C8AC2863A7", AirOdd = "8D40621D58C386435CC412692AD6";
@@ -213,7 +213,7 @@ namespace TTG700.Tests
         }
     }
 
-    /// <summary>L3: UATdecoding.CUatDecoder.</summary>
+    /// <summary>UATdecoding.CUatDecoder.</summary>
     public class CUatDecoderTests
     {
         private readonly CUatDecoder decoder = new CUatDecoder();

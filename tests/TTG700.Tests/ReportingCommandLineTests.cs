@@ -10,7 +10,7 @@ using Xunit;
 namespace TTG700.Tests
 {
     /// <summary>
-    /// The report builders run through the program's own command-line export (R3-R19, R24) on the
+    /// The report builders run through the program's own command-line export on the
     /// .sdf exported from the sample source data. Expected values were worked out from the bits of
     /// each sample message.
     /// </summary>
