@@ -1348,7 +1348,7 @@ namespace TTG700Reporting
                     if ((sVal & 0x10) == 0)
                         row["AC"] = UtilityCode.ConvertQBitZeroToAltitude(Convert.ToUInt16(val, 2)).ToString("0");
                     else
-                        row["AC"] = UtilityCode.BinaryAltitude((ushort)sVal).ToString("0");
+                        row["AC"] = UtilityCode.BinaryAltitude(sVal).ToString("0");
                 }
 
             }
@@ -1435,17 +1435,17 @@ namespace TTG700Reporting
                         // StartBit in the layout rows counts from 1, hence the -1. Example:
                         // StartBit 9 with MaxBits 4 reads Substring(8, 4). StartBit + MaxBits - 1
                         // must not exceed the bit string length.
-                        long Value = Convert.ToInt64(strBin.Substring((int)intStartBit - 1, intMaxBits), 2);
+                        long Value = Convert.ToInt64(strBin.Substring(intStartBit - 1, intMaxBits), 2);
                         row[rDr["ColName"].ToString()] = Value;
                     }
                     else
                         if (rDr["Format"].ToString() == "H")
                         {
                             atgcoding atgFormatHex = new atgcoding();
-                            row[rDr["ColName"].ToString()] = atgFormatHex.GetHexFormat(strBin.Substring((int)intStartBit - 1, intMaxBits));
+                            row[rDr["ColName"].ToString()] = atgFormatHex.GetHexFormat(strBin.Substring(intStartBit - 1, intMaxBits));
                         }
                         else
-                            row[rDr["ColName"].ToString()] = strBin.Substring((int)intStartBit - 1, intMaxBits);
+                            row[rDr["ColName"].ToString()] = strBin.Substring(intStartBit - 1, intMaxBits);
                 }
             }
             if (ShowGrid)
@@ -1520,7 +1520,7 @@ namespace TTG700Reporting
                     intMaxBits = (int)rDr["MaxBits"];
                     if ((rDr["Format"].ToString() == "D") || (rDr["Format"].ToString() == "L"))
                     {
-                        long Value = Convert.ToInt64(strBin.Substring((int)intStartBit - 1, intMaxBits), 2);
+                        long Value = Convert.ToInt64(strBin.Substring(intStartBit - 1, intMaxBits), 2);
                         if (rDr["ColName"].ToString() == "AC")
                         {
                             // Here AC is always read from the fixed bits at zero-based 19..31,
@@ -1533,7 +1533,7 @@ namespace TTG700Reporting
                                 if ((sVal & 0x10) == 0)
                                     row[rDr["ColName"].ToString()] = UtilityCode.ConvertQBitZeroToAltitude(Convert.ToUInt16(val, 2)).ToString("0");
                                 else
-                                    row[rDr["ColName"].ToString()] = UtilityCode.BinaryAltitude((ushort)sVal).ToString("0");
+                                    row[rDr["ColName"].ToString()] = UtilityCode.BinaryAltitude(sVal).ToString("0");
                             }
                         }
                         else
@@ -1543,10 +1543,10 @@ namespace TTG700Reporting
                         if (rDr["Format"].ToString() == "H")
                         {
                             atgcoding atgFormatHex = new atgcoding();
-                            row[rDr["ColName"].ToString()] = atgFormatHex.GetHexFormat(strBin.Substring((int)intStartBit - 1, intMaxBits));
+                            row[rDr["ColName"].ToString()] = atgFormatHex.GetHexFormat(strBin.Substring(intStartBit - 1, intMaxBits));
                         }
                         else
-                            row[rDr["ColName"].ToString()] = strBin.Substring((int)intStartBit - 1, intMaxBits);
+                            row[rDr["ColName"].ToString()] = strBin.Substring(intStartBit - 1, intMaxBits);
                 }
             }
             if (ShowGrid)
@@ -1623,7 +1623,7 @@ namespace TTG700Reporting
                     intMaxBits = (int)rDr["MaxBits"];
                     if ((rDr["Format"].ToString() == "D") || (rDr["Format"].ToString() == "L"))
                     {
-                        long Value = Convert.ToInt64(strBin.Substring((int)intStartBit - 1, intMaxBits), 2);
+                        long Value = Convert.ToInt64(strBin.Substring(intStartBit - 1, intMaxBits), 2);
                         if (rDr["ColName"].ToString() == "AC")
                         {
                             string val = strBin.Substring(intStartBit-1, intMaxBits);
@@ -1633,7 +1633,7 @@ namespace TTG700Reporting
                                 if ((sVal & 0x10) == 0)
                                     row[rDr["ColName"].ToString()] = UtilityCode.ConvertQBitZeroToAltitude(Convert.ToUInt16(val, 2)).ToString("0");
                                 else
-                                    row[rDr["ColName"].ToString()] = UtilityCode.BinaryAltitude((ushort)sVal).ToString("0");
+                                    row[rDr["ColName"].ToString()] = UtilityCode.BinaryAltitude(sVal).ToString("0");
                             }
                         }
                         else
@@ -1643,10 +1643,10 @@ namespace TTG700Reporting
                         if (rDr["Format"].ToString() == "H")
                         {
                             atgcoding atgFormatHex = new atgcoding();
-                            row[rDr["ColName"].ToString()] = atgFormatHex.GetHexFormat(strBin.Substring((int)intStartBit - 1, intMaxBits));
+                            row[rDr["ColName"].ToString()] = atgFormatHex.GetHexFormat(strBin.Substring(intStartBit - 1, intMaxBits));
                         }
                         else
-                            row[rDr["ColName"].ToString()] = strBin.Substring((int)intStartBit - 1, intMaxBits);
+                            row[rDr["ColName"].ToString()] = strBin.Substring(intStartBit - 1, intMaxBits);
                 }
             }
             if (!ShowGrid)
@@ -1726,17 +1726,17 @@ namespace TTG700Reporting
                     intMaxBits = (int)rDr["MaxBits"];
                     if ((rDr["Format"].ToString() == "D") || (rDr["Format"].ToString() == "L"))
                     {
-                        long Value = Convert.ToInt64(strBin.Substring((int)intStartBit - 1, intMaxBits), 2);
+                        long Value = Convert.ToInt64(strBin.Substring(intStartBit - 1, intMaxBits), 2);
                         row[rDr["ColName"].ToString()] = Value;
                     }
                     else
                         if (rDr["Format"].ToString() == "H")
                         {
                             atgcoding atgFormatHex = new atgcoding();
-                            row[rDr["ColName"].ToString()] = atgFormatHex.GetHexFormat(strBin.Substring((int)intStartBit - 1, intMaxBits));
+                            row[rDr["ColName"].ToString()] = atgFormatHex.GetHexFormat(strBin.Substring(intStartBit - 1, intMaxBits));
                         }
                         else
-                            row[rDr["ColName"].ToString()] = strBin.Substring((int)intStartBit - 1, intMaxBits);
+                            row[rDr["ColName"].ToString()] = strBin.Substring(intStartBit - 1, intMaxBits);
                 }
             }
             if (ShowGrid)
@@ -1819,7 +1819,7 @@ namespace TTG700Reporting
                     if ((sVal & 0x10) == 0)
                         row["AC"] = UtilityCode.ConvertQBitZeroToAltitude(Convert.ToUInt16(val, 2)).ToString("0");
                     else
-                        row["AC"] = UtilityCode.BinaryAltitude((ushort)sVal).ToString("0");
+                        row["AC"] = UtilityCode.BinaryAltitude(sVal).ToString("0");
                 }
             }
 
